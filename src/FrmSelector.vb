@@ -56,7 +56,7 @@ Public Class frmSelector
     Public Sub DuplicateViewbwx()
         Dim uidoc As UIDocument = Me.Rvtapp.ActiveUIDocument
         Dim doc As Document = uidoc.Document
-        Dim viewP As View = Nothing
+        Dim viewP As Autodesk.Revit.DB.View = Nothing
 
         viewP = uidoc.ActiveView
 
@@ -239,7 +239,7 @@ Public Class frmSelector
         Me.OpenFileDialog1.Filter = "Revit Model Compare Sheet|*.xlsx*|Comma Delimited|*.csv|All Files|*.*"
         Dim dresult As DialogResult = Me.OpenFileDialog1.ShowDialog
 
-        If dresult = Windows.Forms.DialogResult.Cancel Then
+        If dresult = System.Windows.Forms.DialogResult.Cancel Then
             Exit Sub
         End If
         Dim outcome = SetActiveWorkbook(WorkbookView1, Me.OpenFileDialog1.FileName) ' Open geladen file1.
@@ -296,7 +296,7 @@ Public Class frmSelector
         Me.SaveFileDialog1.Filter = "Revit Model Compare Sheet|*.xlsx"
         Dim dresult As DialogResult = Me.SaveFileDialog1.ShowDialog
 
-        If dresult = Windows.Forms.DialogResult.Cancel Then
+        If dresult = System.Windows.Forms.DialogResult.Cancel Then
             Exit Sub
         End If
         SaveActiveWorkbook(WorkbookView1, Me.SaveFileDialog1.FileName)

@@ -8,6 +8,8 @@ Module Licensing
     Private expiryDate As String
 
     Public ActiveLic As Boolean
+    ' The licence's expiry date, set by CheckL and shown by frmInfo.
+    Public ExpireDateYear, ExpireDateMonth, ExpireDateDay As Integer
     Private bytKey As Byte() = Encryption.CreateKey("LICENSE_PASSPHRASE_PLACEHOLDER")
     ' Initialization vector.
     Private bytIV As Byte() = Encryption.CreateIV("LICENSE_PASSPHRASE_PLACEHOLDER")
@@ -66,7 +68,7 @@ Module Licensing
 
                 Dim reader As BarcodeReader = New BarcodeReader With {
                     .AutoRotate = True,
-                    .TryHarder = True
+                    .Options = New Common.DecodingOptions With {.TryHarder = True}
                 }
 
 

@@ -123,7 +123,7 @@ Public Class frmChanges
                     ' order.
                     materials = msdlEle.GetMaterialIds(False)
                     Dim materialCount As Integer = materials.Count
-                    For cnt As Integer = 0 To materialCount Step 1
+                    For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
                             matStr = matStr & "|" & (TryCast(currDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
@@ -300,7 +300,7 @@ Public Class frmChanges
                         Dim materials As ICollection(Of Autodesk.Revit.DB.ElementId)
                         materials = thisFloor.GetMaterialIds(False)
                         Dim materialCount As Integer = materials.Count
-                        For cnt As Integer = 0 To materialCount Step 1
+                        For cnt As Integer = 0 To materialCount - 1 Step 1
                             Try
                                 matStr = matStr & "|" & (TryCast(currDoc.GetElement(materials(cnt)), Material)).Name
                             Catch ex As Exception
@@ -436,7 +436,7 @@ Public Class frmChanges
                     Dim materials As ICollection(Of Autodesk.Revit.DB.ElementId)
                     materials = thisColumn.GetMaterialIds(False)
                     Dim materialCount As Integer = materials.Count
-                    For cnt As Integer = 0 To materialCount Step 1
+                    For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
                             matStr = matStr & "|" & (TryCast(currDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
@@ -554,7 +554,7 @@ Public Class frmChanges
                     Dim materials As ICollection(Of Autodesk.Revit.DB.ElementId)
                     materials = thisBeam.GetMaterialIds(False)
                     Dim materialCount As Integer = materials.Count
-                    For cnt As Integer = 0 To materialCount Step 1
+                    For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
                             matStr = matStr & "|" & (TryCast(currDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
@@ -674,7 +674,7 @@ Public Class frmChanges
                     Dim materials As ICollection(Of Autodesk.Revit.DB.ElementId)
                     materials = thisColumn.GetMaterialIds(False)
                     Dim materialCount As Integer = materials.Count
-                    For cnt As Integer = 0 To materialCount Step 1
+                    For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
                             matStr = matStr & "|" & (TryCast(currDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
@@ -799,7 +799,7 @@ Public Class frmChanges
                     Dim materials As ICollection(Of Autodesk.Revit.DB.ElementId)
                     materials = msdlEle.GetMaterialIds(False)
                     Dim materialCount As Integer = materials.Count
-                    For cnt As Integer = 0 To materialCount Step 1
+                    For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
                             matStr = matStr & "|" & (TryCast(newDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
@@ -961,7 +961,7 @@ Public Class frmChanges
                         Dim materials As ICollection(Of Autodesk.Revit.DB.ElementId)
                         materials = thisFloor.GetMaterialIds(False)
                         Dim materialCount As Integer = materials.Count
-                        For cnt As Integer = 0 To materialCount Step 1
+                        For cnt As Integer = 0 To materialCount - 1 Step 1
                             Try
                                 matStr = matStr & "|" & (TryCast(newDoc.GetElement(materials(cnt)), Material)).Name
                             Catch ex As Exception
@@ -1090,7 +1090,7 @@ Public Class frmChanges
                     Dim materials As ICollection(Of Autodesk.Revit.DB.ElementId)
                     materials = thisColumn.GetMaterialIds(False)
                     Dim materialCount As Integer = materials.Count
-                    For cnt As Integer = 0 To materialCount Step 1
+                    For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
                             matStr = matStr & "|" & (TryCast(newDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
@@ -1202,7 +1202,7 @@ Public Class frmChanges
                     Dim materials As ICollection(Of Autodesk.Revit.DB.ElementId)
                     materials = thisBeam.GetMaterialIds(False)
                     Dim materialCount As Integer = materials.Count
-                    For cnt As Integer = 0 To materialCount Step 1
+                    For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
                             matStr = matStr & "|" & (TryCast(newDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
@@ -1315,7 +1315,7 @@ Public Class frmChanges
                     Dim materials As ICollection(Of Autodesk.Revit.DB.ElementId)
                     materials = thisColumn.GetMaterialIds(False)
                     Dim materialCount As Integer = materials.Count
-                    For cnt As Integer = 0 To materialCount Step 1
+                    For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
                             matStr = matStr & "|" & (TryCast(newDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
@@ -1459,7 +1459,7 @@ Public Class frmChanges
         ' Collects one entry per current-version row whose comparison threw, across all five
         ' categories.
         Dim newBottomDateList As New List(Of String)
-        rowCount = 0
+        rowCount = 1
 
         ' Row 0 holds each sheet's header, so UsedRange starts at row 0, data starts at row 1, and
         ' RowCount - 1 is the index of the last data row.
@@ -1656,7 +1656,7 @@ Public Class frmChanges
         diffRNG(0, 6).EntireColumn.AutoFit()
         diffRNG(0, 7).EntireColumn.AutoFit()
 
-        rowCount = 0
+        rowCount = 1
         diffCount = 1
 
         ' For floors, level offset, thickness and total face area use tp. Name, level, top and
@@ -1818,7 +1818,7 @@ Public Class frmChanges
         diffRNG(0, 6).EntireColumn.AutoFit()
         diffRNG(0, 7).EntireColumn.AutoFit()
 
-        rowCount = 0
+        rowCount = 1
         diffCount = 1
 
         ' For structural columns, base and top offsets use tp. Location and volume are compared as
@@ -1972,7 +1972,7 @@ Public Class frmChanges
         diffRNG(0, 6).EntireColumn.AutoFit()
         diffRNG(0, 7).EntireColumn.AutoFit()
 
-        rowCount = 0
+        rowCount = 1
         diffCount = 1
 
         ' For beams, offsets, elevations and length use tp. Name, reference level, rotation and
@@ -2199,7 +2199,7 @@ Public Class frmChanges
         diffRNG(0, 6).EntireColumn.AutoFit()
         diffRNG(0, 7).EntireColumn.AutoFit()
 
-        rowCount = 0
+        rowCount = 1
         diffCount = 1
 
         ' Architectural columns use the same columns and rules as structural columns.

@@ -22,10 +22,15 @@ Module Program
         Dim text = Trim(addIn.<Text>.Value)
         Dim asmPath = Path.Combine(Path.GetDirectoryName(manifest), Trim(addIn.<Assembly>.Value))
 
-        ' The add-in must see this host's RevitAPI, even if a copy of it lies beside the add-in.
+        ' The add-in must see this host's RevitAPI, even if a copy of it lies beside the add-in; its
+        ' other assemblies are found in its own folder.
         Dim api = GetType(IExternalCommand).Assembly
         AddHandler AppDomain.CurrentDomain.AssemblyResolve,
-            Function(s, e) If(New AssemblyName(e.Name).Name = api.GetName().Name, api, Nothing)
+            Function(s, e)
+                Dim name = New AssemblyName(e.Name).Name
+                Dim beside = Path.Combine(Path.GetDirectoryName(asmPath), name & ".dll")
+                Return If(name = api.GetName().Name, api, If(File.Exists(beside), Assembly.LoadFrom(beside), Nothing))
+            End Function
         Dim command As IExternalCommand, uiapp As UIApplication
         Try
             command = CType(Activator.CreateInstance(Assembly.LoadFrom(asmPath).GetType(Trim(addIn.<FullClassName>.Value), True)), IExternalCommand)

@@ -13,6 +13,7 @@ Public Class InfoTests
                 File.WriteAllText(invalid, "not a licence")
                 Dim request = Path.Combine(folder, "DeltaTools.licreq")
                 Dim shown As New List(Of String)
+                Dim version = Global.DeltaTools.My.Settings.Ver
                 Dim user As New User()
                 user.Answer("frmInfo", Sub(f)
                                            Dim info = CType(f, frmInfo)
@@ -26,7 +27,7 @@ Public Class InfoTests
                 Run(New c_cmdObjectInfo(), Model(folder, "Current"))
 
                 Assert.Equal(0, user.Pending)
-                Assert.Equal({"No Active License... Current Version: 1.0", "No Active License..."}, shown)
+                Assert.Equal({"No Active License... Current Version: " & version, "No Active License..."}, shown)
                 Assert.StartsWith("Could not read license file", user.Messages(0))
                 Assert.Equal({"Email license request file to licensing@zalmetix.example", "Reset all Delta Tools settings?"}, user.Messages.Skip(1))
                 Assert.False(ActiveLic)

@@ -10,8 +10,8 @@ Public Class ChangeManagerTests
         OnUiThread(
             Sub(output)
                 Dim folder = NewFolder()
-                Dim previous = Model(folder, "Previous", Wall(100), Floor(200), Beam(400))
-                Dim current = Model(folder, "Current", Wall(100, width:=1), Column(301), Beam(400))
+                Dim previous = Model(folder, "Previous", Wall(100), Floor(200), Beam(400), Beam(401))
+                Dim current = Model(folder, "Current", Wall(100, width:=1), Column(301), Beam(400), Beam(401, length:=23))
                 Dim user As New User()
 
                 Dim xlsx = Compare(user, current, previous)
@@ -19,7 +19,8 @@ Public Class ChangeManagerTests
                 Assert.Equal(0, user.Pending)
                 Assert.Equal({"Delta Tools running in Demo mode, only 20 elements per category will be considered."}, user.Messages)
                 Assert.True(File.Exists(xlsx))
-                Assert.Equal({New String() {"100", "Mod: , Width"}, New String() {"400", "No Change"}}, Rows(xlsx, "Walls").Concat(Rows(xlsx, "Structural Beams")))
+                Assert.Equal({New String() {"100", "Mod: , Width"}, New String() {"400", "No Change"},
+                              New String() {"401", "Mod: , Length"}}, Rows(xlsx, "Walls").Concat(Rows(xlsx, "Structural Beams")))
                 Assert.Equal({New String() {"301", "New Element, not present in older version"}}, Rows(xlsx, "Structural Columns"))
                 ' The current model has no floor: the removed one goes under the header.
                 Assert.Equal({New String() {"200", "Removed Element, not present in this version"}}, Rows(xlsx, "Floors"))

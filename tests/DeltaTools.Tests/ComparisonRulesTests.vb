@@ -9,9 +9,10 @@ Public Class ComparisonRulesTests
         OnUiThread(
             Sub(output)
                 Dim folder = NewFolder()
-                Dim previous = Model(folder, "Previous", Wall(100, height:=3.3), Wall(101, height:=3.2), Wall(102),
+                ' Heights are in feet and read in millimetres: these are 3.3, 3.2 and 3.7 mm.
+                Dim previous = Model(folder, "Previous", Wall(100, height:=3.3 / 304.8), Wall(101, height:=3.2 / 304.8), Wall(102),
                                      Column(300, box:="2,1,10"), Column(301, box:="2,1,10"))
-                Dim current = Model(folder, "Current", Wall(100, height:=3.7), Wall(101, height:=3.3),
+                Dim current = Model(folder, "Current", Wall(100, height:=3.7 / 304.8), Wall(101, height:=3.3 / 304.8),
                                     Column(300, box:="1,2,10"), Column(301, box:="2.1,1,10"))
 
                 Dim xlsx = Compare(New User(), current, previous, tolerance:="0.5")

@@ -162,11 +162,11 @@ Friend Module Harness
                        P("Base Offset", "Double", 0), P("Top Level", "ElementId", 11), P("Top Offset", "Double", 0), P("Volume", "Double", 10))
     End Function
 
-    Public Function Beam(id As Integer) As XElement
+    Public Function Beam(id As Integer, Optional length As Double = 20) As XElement
         Return Element(id, "FamilyInstance", "Structural Framing", "W12x26", "curve", "0,0,10,20,0,10", "20,0.5,1", "21",
                        P("Reference Level", "ElementId", 11), P("Start Level Offset", "Double", 0), P("End Level Offset", "Double", 0),
                        P("Elevation at Top", "Double", 10), P("Elevation at Bottom", "Double", 9),
-                       P("Cross-Section Rotation", "Double", 0), P("Length", "Double", 20), P("Volume", "Double", 1))
+                       P("Cross-Section Rotation", "Double", 0), P("Length", "Double", length), P("Volume", "Double", 1))
     End Function
 
     Private Function P(name As String, storage As String, value As Object) As XElement

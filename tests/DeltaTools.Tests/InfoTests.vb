@@ -5,7 +5,15 @@ Public Class InfoTests
 
     <Fact>
     Public Sub ShowsNoLicenceRefusesAnInvalidOneWritesAnEncryptedRequestAndResets()
+        ' A machine with no user.config, whose settings were then saved once, as frmOpenDocs does.
+        Dim appData = Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData))
+        For Each config In appData.GetDirectories().SelectMany(Function(d) d.GetDirectories("DeltaTools.Tests_*")).SelectMany(Function(d) d.GetFiles("user.config"))
+            config.Delete()
+        Next
+        Global.DeltaTools.My.Settings.Reload()
         Settle(tolerance:=3)
+        Global.DeltaTools.My.Settings.Save()
+        Global.DeltaTools.My.Settings.Reload()
         OnUiThread(
             Sub(output)
                 Dim folder = NewFolder()
@@ -13,7 +21,6 @@ Public Class InfoTests
                 File.WriteAllText(invalid, "not a licence")
                 Dim request = Path.Combine(folder, "DeltaTools.licreq")
                 Dim shown As New List(Of String)
-                Dim version = Global.DeltaTools.My.Settings.Ver
                 Dim user As New User()
                 user.Answer("frmInfo", Sub(f)
                                            Dim info = CType(f, frmInfo)
@@ -27,7 +34,7 @@ Public Class InfoTests
                 Run(New c_cmdObjectInfo(), Model(folder, "Current"))
 
                 Assert.Equal(0, user.Pending)
-                Assert.Equal({"No Active License... Current Version: " & version, "No Active License..."}, shown)
+                Assert.Equal({"No Active License... Current Version: 1.0", "No Active License..."}, shown)
                 Assert.StartsWith("Could not read license file", user.Messages(0))
                 Assert.Equal({"Email license request file to licensing@zalmetix.example", "Reset all Delta Tools settings?"}, user.Messages.Skip(1))
                 Assert.False(ActiveLic)

@@ -221,9 +221,17 @@ Namespace Autodesk.Revit.DB
         Public ReadOnly Property Definition As Definition
         Public ReadOnly Property StorageType As StorageType
 
+        ' The length parameters that the add-in reads. A metric project displays them in millimetres.
+        Private Shared ReadOnly Lengths As String() = {"Unconnected Height", "Height Offset From Level", "Elevation at Top",
+            "Elevation at Bottom", "Thickness", "Base Offset", "Top Offset", "Start Level Offset", "End Level Offset", "Length"}
+
         Public Function AsValueString() As String
             Select Case StorageType
-                Case ST.Double : Return CDbl(value).ToString()
+                Case ST.Double
+                    If Lengths.Contains(Definition.Name) Then
+                        Return UnitUtils.Convert(CDbl(value), DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS).ToString()
+                    End If
+                    Return CDbl(value).ToString()
                 Case ST.Integer : Return CInt(value).ToString()
                 Case ST.String : Return CStr(value)
                 Case ST.ElementId

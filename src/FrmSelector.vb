@@ -61,12 +61,15 @@ Public Class frmSelector
         viewP = uidoc.ActiveView
 
         ' Makes up to four dependent copies of the active view per call; each pass is skipped if
-        ' duplication is not allowed.
+        ' duplication is not allowed. Duplicating changes the model, so it runs in a transaction.
+        Dim DupTrans As Transaction = New Transaction(doc, "Duplicate Views")
+        DupTrans.Start()
         For iDup = 1 To 4
             If viewP.CanViewBeDuplicated(ViewDuplicateOption.AsDependent) Then
                 viewP.Duplicate(ViewDuplicateOption.AsDependent)
             End If
         Next
+        DupTrans.Commit()
 
     End Sub
 
@@ -83,11 +86,14 @@ Public Class frmSelector
         Dim catStructCol As Category = doc.Settings.Categories("Structural Columns")
         Dim catCol As Category = doc.Settings.Categories("Columns")
         Dim catStructStrt As Category = doc.Settings.Categories("Structural Framing")
+        Dim VisTrans As Transaction = New Transaction(doc, "Category Transparency")
+        VisTrans.Start()
         doc.ActiveView.SetCategoryOverrides(catWalls.Id, overrideTransparancy)
         doc.ActiveView.SetCategoryOverrides(catFloors.Id, overrideTransparancy)
         doc.ActiveView.SetCategoryOverrides(catStructCol.Id, overrideTransparancy)
         doc.ActiveView.SetCategoryOverrides(catCol.Id, overrideTransparancy)
         doc.ActiveView.SetCategoryOverrides(catStructStrt.Id, overrideTransparancy)
+        VisTrans.Commit()
     End Sub
 
     Public Shared Sub SelectGoed(ByVal iiid As Integer, ByVal strChange As String)
@@ -122,6 +128,7 @@ Public Class frmSelector
         Dim SelTrans As Transaction = Nothing
         uidoc = Rvtapp.OpenAndActivateDocument(SharedParams.compFile1)
         SelTrans = New Transaction(uidoc.Document, "Delta Selection Tool")
+        SelTrans.Start()
 
         Dim coll As List(Of ElementId) = New List(Of ElementId) 'lijst van elementids
         For Each obj As Integer In iiid
@@ -134,7 +141,7 @@ Public Class frmSelector
         Catch ex As Exception 'geef bericht aan gebruiker als het element niet geselecteerd kan worden
             MsgBox("Could not locate the element in the current model.", MsgBoxStyle.Information, "Delta Tools")
             SelTrans.Commit()
-
+            Return
         End Try
         SelTrans.Commit()
     End Sub
@@ -179,13 +186,12 @@ Public Class frmSelector
                             bPassDel = True
                         End If
 
-                        ' The Else runs for every sheet whose name lacks "Added", including
-                        ' "Deleted" sheets, so column 1 replaces the text set just above unless
-                        ' the "Modified" check follows.
+                        ' Column 1 is read only for sheets that are neither "Added" nor "Deleted",
+                        ' so the removed-element text set just above is kept.
                         If activeWorkbook.ActiveWorksheet.Name.Contains("Added") Then
                             strChange = "None"
                             bPassDel = True
-                        Else
+                        ElseIf Not bPassDel Then
                             strChange = iActiveSheet(aa, 1).Value.ToString ' In all other cases this should be filled to properly update model from information
                         End If
 
@@ -246,21 +252,24 @@ Public Class frmSelector
         Dim activeWorkbook As IWorkbook = Me.WorkbookView1.ActiveWorkbook
 
         Me.WorkbookView1.GetLock()
-        ' Cleared first so buttons for the previous workbook's sheets do not remain.
-        Me.btnSheets.DropDownItems.Clear()
-        Dim iWorkSheetCount = activeWorkbook.Worksheets.Count
-        For index = 0 To activeWorkbook.Worksheets.Count - 1
-            Dim subitem As New RibbonButton(activeWorkbook.Worksheets(index).Name)
-            Me.btnSheets.DropDownItems.Add(subitem)
-            AddHandler subitem.Click, AddressOf btnSheetClick
+        Try
+            ' Cleared first so buttons for the previous workbook's sheets do not remain.
+            Me.btnSheets.DropDownItems.Clear()
+            Dim iWorkSheetCount = activeWorkbook.Worksheets.Count
+            For index = 0 To activeWorkbook.Worksheets.Count - 1
+                Dim subitem As New RibbonButton(activeWorkbook.Worksheets(index).Name)
+                Me.btnSheets.DropDownItems.Add(subitem)
+                AddHandler subitem.Click, AddressOf btnSheetClick
 
-        Next
-        ' The first worksheet must carry the two compared model paths in column 0, rows 4 and 6;
-        ' the remap handler writes them back to the same cells of "Info".
-        Dim activeSheet As IRange = activeWorkbook.Worksheets(0).Cells
-        SharedParams.compFile1 = (activeSheet(4, 0).Value.ToString) 'info filepath file1 
-        SharedParams.compFile2 = (activeSheet(6, 0).Value.ToString) 'info filepath file2 
-        Me.WorkbookView1.ReleaseLock()
+            Next
+            ' The first worksheet must carry the two compared model paths in column 0, rows 4 and 6;
+            ' the remap handler writes them back to the same cells of "Info".
+            Dim activeSheet As IRange = activeWorkbook.Worksheets(0).Cells
+            SharedParams.compFile1 = (activeSheet(4, 0).Value.ToString) 'info filepath file1 
+            SharedParams.compFile2 = (activeSheet(6, 0).Value.ToString) 'info filepath file2 
+        Finally
+            Me.WorkbookView1.ReleaseLock()
+        End Try
 
     End Sub
 
@@ -285,7 +294,6 @@ Public Class frmSelector
             WorkbookView1.Visible = True
         Finally
             WorkbookView.ReleaseLock()
-            bResult = False
         End Try
         ' The save dialog defaults to the path last opened.
         Me.SaveFileDialog1.FileName = wbName
@@ -325,11 +333,14 @@ Public Class frmSelector
         If SharedParams.SheetFileUpd Then
             ' Update infosheet
             WorkbookView1.GetLock()
-            Dim activeWorkbook As IWorkbook = Me.WorkbookView1.ActiveWorkbook
-            Dim NewWorksheet As IRange = activeWorkbook.Worksheets("Info").Cells
-            NewWorksheet(4, 0).Value = SharedParams.compFile1  'file1 info
-            NewWorksheet(6, 0).Value = SharedParams.compFile2   'file2 info
-            WorkbookView1.ReleaseLock()
+            Try
+                Dim activeWorkbook As IWorkbook = Me.WorkbookView1.ActiveWorkbook
+                Dim NewWorksheet As IRange = activeWorkbook.Worksheets("Info").Cells
+                NewWorksheet(4, 0).Value = SharedParams.compFile1  'file1 info
+                NewWorksheet(6, 0).Value = SharedParams.compFile2   'file2 info
+            Finally
+                WorkbookView1.ReleaseLock()
+            End Try
 
         End If
 

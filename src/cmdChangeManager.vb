@@ -96,10 +96,9 @@ Public Class c_cmdChangeManager
             Dim app As Autodesk.Revit.ApplicationServices.Application = uiapp.Application
 
             ' Output names sit next to the compared files, e.g. "A.rvt" becomes "A_.tmp" and,
-            ' after the rename below, "A_.rvt". Every ".rvt" in the path is replaced, not only the
-            ' extension.
-            Dim Compfile1_t As String = SharedParams.compFile1.Replace(".rvt", "_.tmp")
-            Dim Compfile2_t As String = SharedParams.compFile2.Replace(".rvt", "_.tmp")
+            ' after the rename below, "A_.rvt". Only the extension is replaced, whatever its case.
+            Dim Compfile1_t As String = System.IO.Path.ChangeExtension(SharedParams.compFile1, Nothing) & "_.tmp"
+            Dim Compfile2_t As String = System.IO.Path.ChangeExtension(SharedParams.compFile2, Nothing) & "_.tmp"
 
             ' Open Model1 and Add Delta Parameters
             Dim uidoc1 As UIDocument = uiapp.OpenAndActivateDocument(SharedParams.compFile1)
@@ -185,32 +184,36 @@ Public Class c_cmdChangeManager
             Dim Cells As SpreadsheetGear.IRange
             Dim UsedRange As SpreadsheetGear.IRange
             ' The workbook lock is held through the reading and the parameter writes, and is
-            ' released after both loops.
+            ' released after both loops, or when the reading fails.
             wb.GetLock()
             application = wb.ActiveWorkbookSet.Workbooks.Item("Difference Document.xlsx")
             Cells = application.Worksheets.Item("Info").Cells
             UsedRange = application.Worksheets.Item("Info").UsedRange
             Dim lineNoList As New List(Of Integer)
             Dim keyDataList As New List(Of String)
-
-            Dim cnt As Integer
-            ' SpreadsheetGear worksheet indexes are zero-based, so this reads the sheets at
-            ' positions 1 to 5. Their rows go into one shared pair of lists.
-            For cnt = 1 To 5
-                Cells = application.Worksheets.Item(cnt).Cells
-                UsedRange = application.Worksheets.Item(cnt).UsedRange
-                ' Cells are zero-based: row 0 is skipped as a header, column 0 holds the element
-                ' id and column 1 the status. A row with an empty status cell has no value, and
-                ' ToString throws and stops the command.
-                For nsht As Integer = 1 To UsedRange.RowCount - 1
-                    lineNoList.Add(CInt(Cells(nsht, 0).Value))
-                    If Cells(nsht, 1).Value.ToString().Contains("Mod:") Then
-                        keyDataList.Add(Cells(nsht, 1).Value.ToString().Substring(0))
-                    Else
-                        keyDataList.Add(Cells(nsht, 1).Value.ToString())
-                    End If
+            Try
+                Dim cnt As Integer
+                ' SpreadsheetGear worksheet indexes are zero-based, so this reads the sheets at
+                ' positions 1 to 5. Their rows go into one shared pair of lists.
+                For cnt = 1 To 5
+                    Cells = application.Worksheets.Item(cnt).Cells
+                    UsedRange = application.Worksheets.Item(cnt).UsedRange
+                    ' Cells are zero-based: row 0 is skipped as a header, column 0 holds the element
+                    ' id and column 1 the status. A row with an empty status cell gives an empty
+                    ' status.
+                    For nsht As Integer = 1 To UsedRange.RowCount - 1
+                        lineNoList.Add(CInt(Cells(nsht, 0).Value))
+                        If Convert.ToString(Cells(nsht, 1).Value).Contains("Mod:") Then
+                            keyDataList.Add(Cells(nsht, 1).Value.ToString().Substring(0))
+                        Else
+                            keyDataList.Add(Convert.ToString(Cells(nsht, 1).Value))
+                        End If
+                    Next
                 Next
-            Next
+            Catch
+                wb.ReleaseLock()
+                Throw
+            End Try
 
             'Set all parameters to Empty every time - This prevents and records that were modified but not flagged by Third Party software from being edited
             For Each e As Element In allelements
@@ -313,13 +316,13 @@ Public Class c_cmdChangeManager
                     ' The previous output .rvt is deleted so the rename below can take its name.
                     My.Computer.FileSystem.DeleteFile(Compfile1_t.Replace(".tmp", ".rvt"))
                 End If
-                My.Computer.FileSystem.CopyFile(compFile1, Compfile1_t)
+                My.Computer.FileSystem.CopyFile(compFile1, Compfile1_t, True)
 
                 ' Please do not remove/change the Try-Catch Block. It ensures compatability with MAC files (HFS)
                 If My.Computer.FileSystem.FileExists(Compfile2_t.Replace(".tmp", ".rvt")) Then
                     My.Computer.FileSystem.DeleteFile(Compfile2_t.Replace(".tmp", ".rvt"))
                 End If
-                My.Computer.FileSystem.CopyFile(compFile2, Compfile2_t)
+                My.Computer.FileSystem.CopyFile(compFile2, Compfile2_t, True)
             Catch
             End Try
 
@@ -327,19 +330,19 @@ Public Class c_cmdChangeManager
             '' Rename the Output Comparison Model Files
             Dim Counter As Integer
             ' The loop retries every 0.5 s. After 61 failed attempts, about 30 s, it gives up and
-            ' the function ends with nothing linked. RenameFile takes a bare file name, not a
-            ' path.
+            ' the command fails with nothing linked. RenameFile takes a bare file name, not a
+            ' path; a file renamed by an earlier attempt is not renamed again.
             Dim Renamed As Boolean = False
             Do Until (Renamed = True)
                 If Counter > 60 Then
                     MsgBox("ZALMETIX cannot write to the destination, please remove all non-project files and temporary files from the model folder.", MsgBoxStyle.Critical, "ZALMETIX")
-                    Exit Function
+                    Return Result.Failed
                 End If
                 System.Threading.Thread.Sleep(500)
                 Counter += 1
                 Try
-                    My.Computer.FileSystem.RenameFile(Compfile1_t, System.IO.Path.GetFileName(Compfile1_t).Replace(".tmp", ".rvt"))
-                    My.Computer.FileSystem.RenameFile(Compfile2_t, System.IO.Path.GetFileName(Compfile2_t).Replace(".tmp", ".rvt"))
+                    If My.Computer.FileSystem.FileExists(Compfile1_t) Then My.Computer.FileSystem.RenameFile(Compfile1_t, System.IO.Path.GetFileName(Compfile1_t).Replace(".tmp", ".rvt"))
+                    If My.Computer.FileSystem.FileExists(Compfile2_t) Then My.Computer.FileSystem.RenameFile(Compfile2_t, System.IO.Path.GetFileName(Compfile2_t).Replace(".tmp", ".rvt"))
                     If My.Computer.FileSystem.FileExists(Compfile1_t.Replace(".tmp", ".rvt")) Then
                         If My.Computer.FileSystem.FileExists(Compfile2_t.Replace(".tmp", ".rvt")) Then
                             Renamed = True
@@ -375,15 +378,18 @@ Public Class c_cmdChangeManager
             tCOPY3.Commit()
             wb.GetLock()
             ' The workbook is saved under the lock so no other holder of wb can write to it during
-            ' the save.
-            application.SaveAs(XLSPath, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
-            wb.ReleaseLock()
+            ' the save; a failed save still releases it.
+            Try
+                application.SaveAs(XLSPath, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
+            Finally
+                wb.ReleaseLock()
+            End Try
 
             ' Start Studying the Views
             Dim activeView As Autodesk.Revit.DB.View = uidoc3.Document.ActiveView
             Dim uiview As UIView = Nothing
-            ' This zooms every open view of the document that was active when the command started.
-            Dim views As IList(Of UIView) = uidoc.GetOpenUIViews()
+            ' This zooms every open view of the new comparison project.
+            Dim views As IList(Of UIView) = uidoc3.GetOpenUIViews()
             For Each uiview In views
                 uiview.ZoomToFit()
             Next uiview

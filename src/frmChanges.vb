@@ -37,6 +37,12 @@ Public Class frmChanges
         Dim currWB As SpreadsheetGear.IWorkbook = Me.WorkbookView1.ActiveWorkbook
         currWB.Worksheets(0).Name = "Info"
         Dim wb As SpreadsheetGear.IWorkbook
+        ' A run that fails before the models are closed below closes them and releases the lock
+        ' before the error goes on.
+        Dim currDoc As Document = Nothing
+        Dim newDoc As Document = Nothing
+        Dim difWb As IWorkbook = Nothing
+        Try
 
         Dim infoRNG As SpreadsheetGear.IRange = currWB.Worksheets("Info").Cells
 
@@ -68,7 +74,7 @@ Public Class frmChanges
         ' Everything from here to the first SaveAs is repeated for f2 further down. Column
         ' positions must stay the same in both copies, in the headers written by CreateNewSheet,
         ' and in the indices read by the comparison.
-        Dim currDoc As Document = Rvtapp.Application.OpenDocumentFile(f1)
+        currDoc = Rvtapp.Application.OpenDocumentFile(f1)
         Dim ec As FilteredElementCollector = New FilteredElementCollector(currDoc)
         Dim walls As IList(Of Element) = ec.OfClass(GetType(Wall)).ToElements()
 
@@ -733,7 +739,7 @@ Public Class frmChanges
         currWB.SaveAs(Path.GetTempPath & "Current Model.xlsx", FileFormat.OpenXMLWorkbook)
 
         Dim newApp As Autodesk.Revit.ApplicationServices.Application = currDoc.Application
-        Dim newDoc As Document = Rvtapp.Application.OpenDocumentFile(f2)
+        newDoc = Rvtapp.Application.OpenDocumentFile(f2)
 
         ' The previous version goes into a new workbook in the same workbook set. Both extractions
         ' and the difference workbook therefore share one set and one lock.
@@ -1380,7 +1386,7 @@ Public Class frmChanges
 
         ' A fresh workbook for the result. It is saved to the temp folder while still empty; this
         ' method writes nothing further to that file.
-        Dim difWb As IWorkbook = Me.WorkbookView1.ActiveWorkbookSet.Workbooks.Add
+        difWb = Me.WorkbookView1.ActiveWorkbookSet.Workbooks.Add
         difWb.SaveAs(Path.GetTempPath & "Difference Document.xlsx", FileFormat.OpenXMLWorkbook)
 
         ' Each Add is followed by renaming the last sheet. This relies on Add appending the new
@@ -1457,7 +1463,7 @@ Public Class frmChanges
         Dim f1VF As String = ""
         Dim f2VF As String = ""
         ' Collects one entry per current-version row whose comparison threw, across all five
-        ' categories.
+        ' categories; they are listed on the Info sheet at the end.
         Dim newBottomDateList As New List(Of String)
         rowCount = 1
 
@@ -1604,7 +1610,7 @@ Public Class frmChanges
 
             Catch ex As Exception
                 ' The category, row index and exception text go into newBottomDateList. The
-                ' element gets no row in the difference sheet.
+                ' element gets no row in the difference sheet but is listed on the Info sheet.
                 newBottomDateList.Add("Walls Line " & currVersionCount & " - " & ex.ToString)
 
             End Try
@@ -2333,6 +2339,18 @@ Public Class frmChanges
 
         diffRNG(0, 0).EntireColumn.AutoFit()
         diffRNG(0, 1).EntireColumn.AutoFit()
+
+        ' Rows whose comparison threw are listed on the Info sheet, below the model paths.
+        For errRow = 0 To newBottomDateList.Count - 1
+            difWb.Worksheets("Info").Cells(8 + errRow, 0).Value = newBottomDateList(errRow)
+        Next
+
+        Catch
+            If currDoc IsNot Nothing Then currDoc.Close(False)
+            If newDoc IsNot Nothing Then newDoc.Close(False)
+            Me.WorkbookView1.ReleaseLock()
+            Throw
+        End Try
 
         ' The two extraction workbooks are closed, and both models are closed with Close(False),
         ' which discards any changes made to them.

@@ -28,10 +28,9 @@ Public Class frmOpenDocs
         compFile1 = txtCurMod.Text
         compFile2 = txtPrevMod.Text
         SaveFileDialog1.Filter = "Revit Comparison Project|*.rvt"
-        ' Swaps the current model's file name for "Comparison Project" plus year-month-day. Month
-        ' and day are not zero-padded. Replace acts on every occurrence of that name in the full
-        ' path, including folder names.
-        SaveFileDialog1.FileName = txtCurMod.Text.Replace(Path.GetFileNameWithoutExtension(txtCurMod.Text), "Comparison Project " & DateTime.Now.Year & "-" & DateTime.Now.Month & "-" & DateTime.Now.Day)
+        ' Swaps the current model's file name for "Comparison Project" plus year-month-day, in the
+        ' same folder. Month and day are not zero-padded.
+        SaveFileDialog1.FileName = Path.Combine(Path.GetDirectoryName(txtCurMod.Text), "Comparison Project " & DateTime.Now.Year & "-" & DateTime.Now.Month & "-" & DateTime.Now.Day & Path.GetExtension(txtCurMod.Text))
         If SaveFileDialog1.ShowDialog = DialogResult.Cancel Then
             ' GoOn stays False on cancel and the form stays open.
             GoOn = False
@@ -39,8 +38,8 @@ Public Class frmOpenDocs
         Else
             SaveAsPath = SaveFileDialog1.FileName
             ' The Excel report sits beside the project, e.g. C:\Jobs\Comparison Project.rvt gives
-            ' C:\Jobs\Comparison Project.xlsx; the match is case-sensitive.
-            XLSPath = SaveFileDialog1.FileName.Replace(".rvt", ".xlsx")
+            ' C:\Jobs\Comparison Project.xlsx.
+            XLSPath = Path.ChangeExtension(SaveFileDialog1.FileName, ".xlsx")
         End If
 
         GoOn = True

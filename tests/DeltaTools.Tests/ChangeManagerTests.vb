@@ -41,11 +41,66 @@ Public Class ChangeManagerTests
                 Assert.True(File.Exists(Path.Combine(folder, "Previous_.rvt")))
                 Assert.Equal({"Revit: linked " & Path.Combine(folder, "Current_.rvt") & " in " & SaveAsPath,
                               "Revit: linked " & Path.Combine(folder, "Previous_.rvt") & " in " & SaveAsPath}, Lines(output, "Revit: linked"))
+                ' The current model, active at the start, is closed by then: the new project's views are zoomed.
+                Assert.Equal({"Revit: zoomed Level 1 in " & SaveAsPath}, Lines(output, "Revit: zoomed"))
 
                 Dim selector = Application.OpenForms.OfType(Of frmSelector)().Single()
                 Using wbk As New ClosedXML.Excel.XLWorkbook(xlsx)
                     Assert.Equal(wbk.Worksheets.Select(Function(s) s.Name), selector.btnSheets.DropDownItems.Cast(Of ToolStripItem)().Select(Function(i) i.Text))
                 End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub KeepsTheModelsTheProjectAndTheWorkbookApartWhateverLiesInTheFolder()
+        Settle()
+        OnUiThread(
+            Sub(output)
+                Dim folder = NewFolder()
+                ' Upper-case extensions, a copy left by an earlier run that failed, and a folder in the
+                ' way of the second copy's name until the first copy has its own.
+                Dim current = Path.Combine(folder, "Current.RVT")
+                File.Move(Model(folder, "Current", Wall(100, width:=1)), current)
+                Dim previous = Path.Combine(folder, "Previous.RVT")
+                File.Move(Model(folder, "Previous", Wall(100)), previous)
+                File.WriteAllText(Path.Combine(folder, "Current_.tmp"), "left by an earlier run")
+                Dim inTheWay = Directory.CreateDirectory(Path.Combine(folder, "Previous_.rvt")).FullName
+                Dim firstCopy = Path.Combine(folder, "Current_.rvt")
+                Threading.Tasks.Task.Run(Sub()
+                                             Do Until File.Exists(firstCopy)
+                                                 Threading.Thread.Sleep(20)
+                                             Loop
+                                             Threading.Thread.Sleep(200)
+                                             Directory.Delete(inTheWay)
+                                         End Sub)
+
+                Dim xlsx = Compare(New User(), current, previous)
+
+                Assert.Equal(Path.Combine(folder, "Comparison Project " & Date.Now.Year & "-" & Date.Now.Month & "-" & Date.Now.Day & ".RVT"), SaveAsPath)
+                Assert.Equal(Path.ChangeExtension(SaveAsPath, ".xlsx"), xlsx)
+                Assert.Equal({New String() {"100", "Mod: , Width"}}, Rows(xlsx, "Walls"))
+                Assert.Equal("Model", XDocument.Load(SaveAsPath).Root.Name.LocalName)
+                Assert.Equal("Mod: , Width", DeltaStatus(current)("100"))
+                Assert.Equal("Mod: , Width", DeltaStatus(firstCopy)("100"))
+                Assert.Equal("Mod: , Width", DeltaStatus(inTheWay)("100"))
+                Assert.Equal({"Revit: linked " & firstCopy & " in " & SaveAsPath, "Revit: linked " & inTheWay & " in " & SaveAsPath},
+                             Lines(output, "Revit: linked"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AComparisonThatFailsClosesTheModelsItOpenedAndFreesTheWorkbook()
+        Settle()
+        OnUiThread(
+            Sub(output)
+                Dim folder = NewFolder()
+                Dim current = Model(folder, "Current", Wall(100))
+
+                ' The previous revision is not there: the comparison fails as it opens it.
+                Assert.Throws(Of FileNotFoundException)(Sub() Compare(New User(), current, Path.Combine(folder, "Previous.rvt")))
+
+                Assert.Equal({"Revit: closed " & current & " (not saved)"}, Lines(output, "Revit: closed"))
+                Assert.True(Unlocked(Application.OpenForms.OfType(Of frmChanges)().Single().WorkbookView1))
             End Sub)
     End Sub
 

@@ -10,9 +10,17 @@ Public Class ComparisonRulesTests
             Sub(output)
                 Dim folder = NewFolder()
                 ' Heights are in feet and read in millimetres: these are 3.3, 3.2 and 3.7 mm.
-                Dim previous = Model(folder, "Previous", Wall(100, height:=3.3 / 304.8), Wall(101, height:=3.2 / 304.8), Wall(102),
+                ' Wall 103's height reads as no number: it can't be compared.
+                Dim unreadable = Function()
+                                     Dim w = Wall(103)
+                                     Dim height = w.Elements("Parameter").Single(Function(p) p.@name = "Unconnected Height")
+                                     height.SetAttributeValue("storage", "String")
+                                     height.SetAttributeValue("value", "tall")
+                                     Return w
+                                 End Function
+                Dim previous = Model(folder, "Previous", Wall(100, height:=3.3 / 304.8), Wall(101, height:=3.2 / 304.8), Wall(102), unreadable(),
                                      Column(300, box:="2,1,10"), Column(301, box:="2,1,10"))
-                Dim current = Model(folder, "Current", Wall(100, height:=3.7 / 304.8), Wall(101, height:=3.3 / 304.8),
+                Dim current = Model(folder, "Current", Wall(100, height:=3.7 / 304.8), Wall(101, height:=3.3 / 304.8), unreadable(),
                                     Column(300, box:="1,2,10"), Column(301, box:="2.1,1,10"))
 
                 Dim xlsx = Compare(New User(), current, previous, tolerance:="0.5")
@@ -21,6 +29,8 @@ Public Class ComparisonRulesTests
                               New String() {"102", "Removed Element, not present in this version"}}, Rows(xlsx, "Walls"))
                 Assert.Equal({New String() {"300", "Mod: , Extended Geometry"}, New String() {"301", "No Change"}}, Rows(xlsx, "Structural Columns"))
                 Assert.Equal({"102"}, Ids(xlsx, "Walls - Deleted"))
+                ' The wall that could not be compared is listed on the Info sheet, by its row.
+                Assert.StartsWith("Walls Line 3 - System.InvalidCastException", Rows(xlsx, "Info").Last()(0))
             End Sub)
     End Sub
 

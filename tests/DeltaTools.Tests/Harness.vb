@@ -123,6 +123,14 @@ Friend Module Harness
         Return command.Execute(New ExternalCommandData(uiapp), "", New ElementSet())
     End Function
 
+    ''' <summary>True when another thread can take the view's lock: nobody is left holding it.</summary>
+    Public Function Unlocked(view As SpreadsheetGear.Windows.Forms.WorkbookView) As Boolean
+        Return Threading.Tasks.Task.Run(Sub()
+                                            view.GetLock()
+                                            view.ReleaseLock()
+                                        End Sub).Wait(5000)
+    End Function
+
     Public Function NewFolder() As String
         Dim folder = Path.Combine(Path.GetTempPath(), "DeltaToolsTests", Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)

@@ -15,7 +15,7 @@ Public Class ObjectSelectorTests
             info.Cell(5, 1).SetValue(current)
             info.Cell(7, 1).SetValue(previous)
             Fill(wbk.AddWorksheet("Walls"), {"100", "No Change"}, {"101", "Mod: , Width"}, {"999", "No Change"})
-            Fill(wbk.AddWorksheet("Walls - Deleted"), {"200"})
+            Fill(wbk.AddWorksheet("Walls - Deleted"), {"200"}, {"100", "checked"})
             Fill(wbk.AddWorksheet("Walls - Modified"), {"101", "Mod: , Width"})
             wbk.SaveAs(file)
         End Using
@@ -68,6 +68,9 @@ Public Class ObjectSelectorTests
 
                 Pick(selector, "Walls - Deleted", 1)
                 Assert.Equal("Revit: selected 200 in " & previous, Lines(output, "Revit: selected").Last())
+                ' A note beside a deleted element does not send it to the current model.
+                Pick(selector, "Walls - Deleted", 2)
+                Assert.Equal("Revit: selected 100 in " & previous, Lines(output, "Revit: selected").Last())
                 Pick(selector, "Walls - Modified", 1)
                 Assert.Equal("Revit: selected 101 in " & previous, Lines(output, "Revit: selected").Last())
                 Pick(selector, "Walls", 2)
@@ -77,8 +80,45 @@ Public Class ObjectSelectorTests
 
                 user.Msg("OK")
                 Pick(selector, "Walls", 3)
-                Assert.Equal({"Could not locate the element in the current model."}, user.Messages)
+                user.Msg("OK")
+                Pick(selector, "Walls", 1, 3)
+                Assert.Equal({"Could not locate the element in the current model.", "Could not locate the element in the current model."}, user.Messages)
                 Assert.Equal(0, user.Pending)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DuplicatesTheActiveViewAndMakesTheCategoriesTransparent()
+        Settle()
+        OnUiThread(
+            Sub(output)
+                Run(New cmdObjectSelector(), current)
+                Dim selector = Application.OpenForms.OfType(Of frmSelector)().Single()
+
+                selector.DuplicateViewbwx()
+                selector.setCatVis()
+
+                Assert.Equal(4, Lines(output, "Revit: duplicated Level 1 as dependent in " & current).Length)
+                Assert.Equal({"Walls", "Floors", "Structural Columns", "Columns", "Structural Framing"}.Select(Function(c) "Revit: override " & c & " in Level 1"),
+                             Lines(output, "Revit: override"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ASheetWithoutTheModelPathsFailsToOpenAndLeavesTheViewFree()
+        Settle()
+        OnUiThread(
+            Sub(output)
+                Dim user As New User()
+                Run(New cmdObjectSelector(), current)
+                Dim selector = Application.OpenForms.OfType(Of frmSelector)().Single()
+                Dim csv = Path.Combine(folder, "Walls.csv")
+                File.WriteAllText(csv, "ID:,Tracked Changes:" & vbLf & "100,No Change" & vbLf)
+                user.File(csv)
+
+                Assert.Throws(Of NullReferenceException)(Sub() selector.RibbonButton1.PerformClick())
+                Assert.Equal(0, user.Pending)
+                Assert.True(Unlocked(selector.WorkbookView1))
             End Sub)
     End Sub
 

@@ -14,6 +14,7 @@ Namespace Autodesk.Revit.DB
         Friend ReadOnly Links As New List(Of String)
         Friend ReadOnly LinkTypeIds As New HashSet(Of Integer)
         Friend ReadOnly UIDoc As UI.UIDocument
+        Friend OpenTransaction As Transaction
         Private nextId As Integer = 1
 
         Private Sub New(app As ApplicationServices.Application, path As String)
@@ -75,7 +76,13 @@ Namespace Autodesk.Revit.DB
             Next
         End Sub
 
+        ''' <summary>Revit refuses a change to the model while no transaction of the document is open.</summary>
+        Friend Sub Modifying()
+            If OpenTransaction Is Nothing Then Throw New InvalidOperationException("Attempt to modify the model outside of transaction.")
+        End Sub
+
         Friend Function Bind(name As String, cats As IEnumerable(Of String)) As Boolean
+            Modifying()
             If Bindings.ContainsKey(name) Then Return False
             Bindings(name) = cats.Distinct().ToList()
             ApplyBindings()
@@ -241,12 +248,19 @@ Namespace Autodesk.Revit.DB
         Public ReadOnly Property Definitions As IEnumerable(Of Definition)
     End Class
 
+    ''' <summary>At most one open transaction per document: Revit refuses to start a second or to commit one that is not open.</summary>
     Public Class Transaction
+        Private ReadOnly doc As Document
         Public Sub New(document As Document, name As String)
+            doc = document
         End Sub
         Public Sub Start()
+            If doc.OpenTransaction IsNot Nothing Then Throw New InvalidOperationException("Starting a new transaction is not permitted: another transaction is open in the document.")
+            doc.OpenTransaction = Me
         End Sub
         Public Sub Commit()
+            If doc.OpenTransaction IsNot Me Then Throw New InvalidOperationException("The transaction has not been started.")
+            doc.OpenTransaction = Nothing
         End Sub
     End Class
 
@@ -299,6 +313,7 @@ Namespace Autodesk.Revit.DB
             Return True
         End Function
         Public Function Duplicate(duplicateOption As ViewDuplicateOption) As ElementId
+            Doc.Modifying()
             Dim n = Doc.Elements.OfType(Of View)().Count(Function(v) v.Name.StartsWith(Name & " - Dependent ")) + 1
             Dim v2 As New View(Doc, Doc.NewId(), Name & " - Dependent " & n)
             Doc.Add(v2)
@@ -306,6 +321,7 @@ Namespace Autodesk.Revit.DB
             Return v2.Id
         End Function
         Public Sub SetCategoryOverrides(categoryId As ElementId, overrideGraphicSettings As OverrideGraphicSettings)
+            Doc.Modifying()
             Dim cat = Doc.Settings.Categories.FindById(categoryId)
             If cat Is Nothing Then Throw New ArgumentException("categoryId is not a category of this document")
             Console.WriteLine("Revit: override " & cat.Name & " in " & Name)
@@ -352,6 +368,7 @@ Namespace Autodesk.Revit.DB
         Private Sub New()
         End Sub
         Public Shared Function Create(document As Document, path As ModelPath, options As RevitLinkOptions) As RevitLinkLoadResult
+            document.Modifying()
             Dim id = document.NewId()
             document.LinkTypeIds.Add(id)
             document.Links.Add(path.Text)
@@ -364,6 +381,7 @@ Namespace Autodesk.Revit.DB
         Private Sub New()
         End Sub
         Public Shared Function Create(document As Document, revitLinkTypeId As ElementId) As RevitLinkInstance
+            document.Modifying()
             If revitLinkTypeId Is Nothing OrElse Not document.LinkTypeIds.Contains(revitLinkTypeId.IntegerValue) Then
                 Throw New ArgumentException("revitLinkTypeId is not a link type of this document")
             End If

@@ -242,6 +242,7 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Function SetValueString(valueString As String) As Boolean
+            doc.Modifying()
             Select Case StorageType
                 Case ST.Double
                     Dim d As Double
@@ -269,6 +270,7 @@ Namespace Autodesk.Revit.DB
             Return Assign(ST.ElementId, value)
         End Function
         Private Function Assign(storage As StorageType, v As Object) As Boolean
+            doc.Modifying()
             If storage <> StorageType Then Return False
             value = v
             Return True

@@ -81,6 +81,7 @@ Namespace Autodesk.Revit.UI
         End Sub
 
         Public Function GetOpenUIViews() As IList(Of UIView)
+            If Not Document.Application.UIOpen.Contains(Document) Then Throw New InvalidOperationException("The document is closed.")
             Return Document.Elements.OfType(Of View)().Select(Function(v) New UIView(v)).ToList()
         End Function
     End Class

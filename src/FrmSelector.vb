@@ -50,11 +50,11 @@ Public Class frmSelector
 
     Private Sub WorkbookView1_ActiveTabChanged(sender As Object, e As SpreadsheetGear.Windows.Forms.ActiveTabChangedEventArgs) Handles WorkbookView1.ActiveTabChanged
         ' Keeps the name of the sheet tab the user switched to.
-        Me.ActiveSheetName = e.Sheet.Name
+        ActiveSheetName = e.Sheet.Name
     End Sub
 
-    Public Sub DuplicateViewbwx()
-        Dim uidoc As UIDocument = Me.Rvtapp.ActiveUIDocument
+    Public Sub DuplicateView()
+        Dim uidoc As UIDocument = Rvtapp.ActiveUIDocument
         Dim doc As Document = uidoc.Document
         Dim viewP As Autodesk.Revit.DB.View = Nothing
 
@@ -74,7 +74,7 @@ Public Class frmSelector
     End Sub
 
     Public Sub setCatVis()
-        Dim uidoc As UIDocument = Me.Rvtapp.ActiveUIDocument
+        Dim uidoc As UIDocument = Rvtapp.ActiveUIDocument
         Dim doc As Document = uidoc.Document
 
         Dim overrideTransparancy As OverrideGraphicSettings = New OverrideGraphicSettings()
@@ -96,7 +96,7 @@ Public Class frmSelector
         VisTrans.Commit()
     End Sub
 
-    Public Shared Sub SelectGoed(ByVal iiid As Integer, ByVal strChange As String)
+    Public Shared Sub SelectGoed(ByVal elementId As Integer, ByVal strChange As String)
         Dim uidoc As UIDocument = Rvtapp.ActiveUIDocument
         ' This text must match exactly the value set in the selection handler; it is the only case
         ' that opens compFile2, and every other value opens compFile1.
@@ -106,7 +106,7 @@ Public Class frmSelector
             uidoc = Rvtapp.OpenAndActivateDocument(SharedParams.compFile1)
         End If
 
-        Dim IDE As ElementId = New ElementId(Convert.ToInt32(iiid)) 'id maken van element 
+        Dim IDE As ElementId = New ElementId(elementId) 'id maken van element 
         Dim coll As List(Of ElementId) = New List(Of ElementId) 'lijst van elementids
 
         coll.Add(IDE) 'obj toevoegen
@@ -123,7 +123,7 @@ Public Class frmSelector
     ''' <summary>
     ''' Always opens compFile1, whatever sheet the rows came from; the change text is not used here.
     ''' </summary>
-    Public Shared Sub SelectGoed(ByVal iiid() As Integer)
+    Public Shared Sub SelectGoed(ByVal elementIds() As Integer)
         Dim uidoc As UIDocument = Rvtapp.ActiveUIDocument
         Dim SelTrans As Transaction = Nothing
         uidoc = Rvtapp.OpenAndActivateDocument(SharedParams.compFile1)
@@ -131,8 +131,8 @@ Public Class frmSelector
         SelTrans.Start()
 
         Dim coll As List(Of ElementId) = New List(Of ElementId) 'lijst van elementids
-        For Each obj As Integer In iiid
-            Dim IDE As ElementId = New ElementId(Convert.ToInt32(obj)) 'id maken van element 
+        For Each obj As Integer In elementIds
+            Dim IDE As ElementId = New ElementId(obj) 'id maken van element 
             coll.Add(IDE) 'obj toevoegen
         Next
 
@@ -160,7 +160,7 @@ Public Class frmSelector
             Dim iDid As New List(Of Integer)
             ' Column 0 of each selected row holds the element id and column 1 the change text.
             For i = 0 To currRange.RowCount - 1
-                Dim aa As Integer = i + CurrRow
+                Dim row As Integer = i + CurrRow
 
                 ' The lock is taken once per row and released on every path below before the next
                 ' pass.
@@ -174,7 +174,7 @@ Public Class frmSelector
                     ' silently.
                     Try
                         'First get ElementId
-                        Dim IDI As Integer = Convert.ToInt32(iActiveSheet(aa, 0).Value.ToString)
+                        Dim IDI As Integer = Convert.ToInt32(iActiveSheet(row, 0).Value.ToString)
 
                         iDid.Add(IDI)
 
@@ -192,7 +192,7 @@ Public Class frmSelector
                             strChange = "None"
                             bPassDel = True
                         ElseIf Not bPassDel Then
-                            strChange = iActiveSheet(aa, 1).Value.ToString ' In all other cases this should be filled to properly update model from information
+                            strChange = iActiveSheet(row, 1).Value.ToString ' In all other cases this should be filled to properly update model from information
                         End If
 
                         ' "Modified" sheets reuse the removed-element text so a single pick opens
@@ -202,7 +202,7 @@ Public Class frmSelector
                             bPassDel = True
                         End If
 
-                        If Not bPassDel Then strChange = iActiveSheet(aa, 1).Value.ToString
+                        If Not bPassDel Then strChange = iActiveSheet(row, 1).Value.ToString
 
                     Catch ex As Exception
                     End Try
@@ -347,7 +347,7 @@ Public Class frmSelector
     End Sub
 
     Private Sub RibbonButton5_Click(sender As Object, e As EventArgs)
-        DuplicateViewbwx()
+        DuplicateView()
     End Sub
 
     Private Sub RibbonButton6_Click(sender As Object, e As EventArgs)

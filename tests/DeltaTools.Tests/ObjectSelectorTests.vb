@@ -95,7 +95,7 @@ Public Class ObjectSelectorTests
                 Run(New cmdObjectSelector(), current)
                 Dim selector = Application.OpenForms.OfType(Of frmSelector)().Single()
 
-                selector.DuplicateViewbwx()
+                selector.DuplicateView()
                 selector.setCatVis()
 
                 Assert.Equal(4, Lines(output, "Revit: duplicated Level 1 as dependent in " & current).Length)

@@ -30,9 +30,8 @@ Public Class frmSelector
         Me.WorkbookView1.GetLock()
         Try
             ' Any failure opening the sheet is swallowed, which leaves the sheet dropdown empty.
-            Dim outcome = SetActiveWorkbook(WorkbookView1, SharedParams.XLSPath) ' Open geladen file1.
+            SetActiveWorkbook(WorkbookView1, SharedParams.XLSPath) ' Open geladen file1.
             Dim activeWorkbook As IWorkbook = Me.WorkbookView1.ActiveWorkbook
-            Dim iWorkSheetCount = activeWorkbook.Worksheets.Count
 
             ' One dropdown button per worksheet, labelled with its name for btnSheetClick.
             For index = 0 To activeWorkbook.Worksheets.Count - 1
@@ -166,7 +165,6 @@ Public Class frmSelector
                 ' pass.
                 Me.WorkbookView1.GetLock()
                 Dim activeWorkbook As IWorkbook = Me.WorkbookView1.ActiveWorkbook
-                Dim iWorkSheetCount = activeWorkbook.Worksheets.Count
                 Dim iActiveSheet As IRange = activeWorkbook.ActiveWorksheet.Cells
 
                 Try
@@ -248,14 +246,13 @@ Public Class frmSelector
         If dresult = System.Windows.Forms.DialogResult.Cancel Then
             Exit Sub
         End If
-        Dim outcome = SetActiveWorkbook(WorkbookView1, Me.OpenFileDialog1.FileName) ' Open geladen file1.
+        SetActiveWorkbook(WorkbookView1, Me.OpenFileDialog1.FileName) ' Open geladen file1.
         Dim activeWorkbook As IWorkbook = Me.WorkbookView1.ActiveWorkbook
 
         Me.WorkbookView1.GetLock()
         Try
             ' Cleared first so buttons for the previous workbook's sheets do not remain.
             Me.btnSheets.DropDownItems.Clear()
-            Dim iWorkSheetCount = activeWorkbook.Worksheets.Count
             For index = 0 To activeWorkbook.Worksheets.Count - 1
                 Dim subitem As New RibbonButton(activeWorkbook.Worksheets(index).Name)
                 Me.btnSheets.DropDownItems.Add(subitem)

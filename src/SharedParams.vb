@@ -17,7 +17,7 @@ Module SharedParams
     ' True when frmSelLinks has set both model paths again.
     Public SheetFileUpd As Boolean
     ' The view holding the difference workbook, handed from frmChanges to cmdChangeManager.
-    Public wb As SpreadsheetGear.Windows.Forms.WorkbookView
+    Public difView As SpreadsheetGear.Windows.Forms.WorkbookView
     Public doc1 As Autodesk.Revit.DB.Document
     Public doc2 As Autodesk.Revit.DB.Document
 End Module

@@ -174,21 +174,21 @@ Public Class c_cmdChangeManager
             Dim catCollOneFloors As FilteredElementCollector = New FilteredElementCollector(uidoc1.Document).OfCategory(BuiltInCategory.OST_Floors)
             Dim catCollTwoStrFraming As FilteredElementCollector = New FilteredElementCollector(uidoc1.Document).OfCategory(BuiltInCategory.OST_StructuralFraming)
             Dim catCollThreeStrColumn As FilteredElementCollector = New FilteredElementCollector(uidoc1.Document).OfCategory(BuiltInCategory.OST_StructuralColumns)
-            Dim catCollFourStrColumn As FilteredElementCollector = New FilteredElementCollector(uidoc1.Document).OfCategory(BuiltInCategory.OST_Walls)
-            Dim catCollFiveStrColumn As FilteredElementCollector = New FilteredElementCollector(uidoc1.Document).OfCategory(BuiltInCategory.OST_Columns)
+            Dim catCollFourWalls As FilteredElementCollector = New FilteredElementCollector(uidoc1.Document).OfCategory(BuiltInCategory.OST_Walls)
+            Dim catCollFiveColumns As FilteredElementCollector = New FilteredElementCollector(uidoc1.Document).OfCategory(BuiltInCategory.OST_Columns)
 
-            Dim allFilteredElements As FilteredElementCollector = catCollOneFloors.UnionWith(catCollTwoStrFraming).UnionWith(catCollThreeStrColumn).UnionWith(catCollFourStrColumn).UnionWith(catCollFiveStrColumn)
+            Dim allFilteredElements As FilteredElementCollector = catCollOneFloors.UnionWith(catCollTwoStrFraming).UnionWith(catCollThreeStrColumn).UnionWith(catCollFourWalls).UnionWith(catCollFiveColumns)
             Dim allelements As ICollection(Of Element) = allFilteredElements.ToElements()
 
-            Dim application As SpreadsheetGear.IWorkbook
+            Dim difWb As SpreadsheetGear.IWorkbook
             Dim Cells As SpreadsheetGear.IRange
             Dim UsedRange As SpreadsheetGear.IRange
             ' The workbook lock is held through the reading and the parameter writes, and is
             ' released after both loops, or when the reading fails.
-            wb.GetLock()
-            application = wb.ActiveWorkbookSet.Workbooks.Item("Difference Document.xlsx")
-            Cells = application.Worksheets.Item("Info").Cells
-            UsedRange = application.Worksheets.Item("Info").UsedRange
+            difView.GetLock()
+            difWb = difView.ActiveWorkbookSet.Workbooks.Item("Difference Document.xlsx")
+            Cells = difWb.Worksheets.Item("Info").Cells
+            UsedRange = difWb.Worksheets.Item("Info").UsedRange
             Dim lineNoList As New List(Of Integer)
             Dim keyDataList As New List(Of String)
             Try
@@ -196,8 +196,8 @@ Public Class c_cmdChangeManager
                 ' SpreadsheetGear worksheet indexes are zero-based, so this reads the sheets at
                 ' positions 1 to 5. Their rows go into one shared pair of lists.
                 For cnt = 1 To 5
-                    Cells = application.Worksheets.Item(cnt).Cells
-                    UsedRange = application.Worksheets.Item(cnt).UsedRange
+                    Cells = difWb.Worksheets.Item(cnt).Cells
+                    UsedRange = difWb.Worksheets.Item(cnt).UsedRange
                     ' Cells are zero-based: row 0 is skipped as a header, column 0 holds the element
                     ' id and column 1 the status. A row with an empty status cell gives an empty
                     ' status.
@@ -211,7 +211,7 @@ Public Class c_cmdChangeManager
                     Next
                 Next
             Catch
-                wb.ReleaseLock()
+                difView.ReleaseLock()
                 Throw
             End Try
 
@@ -251,7 +251,7 @@ Public Class c_cmdChangeManager
                     End If
                 Next
             Next
-            wb.ReleaseLock()
+            difView.ReleaseLock()
 
             tCOPY.Commit()
 
@@ -264,10 +264,10 @@ Public Class c_cmdChangeManager
             Dim catColl2OneFloors As FilteredElementCollector = New FilteredElementCollector(uidoc2.Document).OfCategory(BuiltInCategory.OST_Floors)
             Dim catColl2TwoStrFraming As FilteredElementCollector = New FilteredElementCollector(uidoc2.Document).OfCategory(BuiltInCategory.OST_StructuralFraming)
             Dim catColl2ThreeStrColumn As FilteredElementCollector = New FilteredElementCollector(uidoc2.Document).OfCategory(BuiltInCategory.OST_StructuralColumns)
-            Dim catColl2FourStrColumn As FilteredElementCollector = New FilteredElementCollector(uidoc2.Document).OfCategory(BuiltInCategory.OST_Walls)
-            Dim catColl2FiveStrColumn As FilteredElementCollector = New FilteredElementCollector(uidoc2.Document).OfCategory(BuiltInCategory.OST_Columns)
+            Dim catColl2FourWalls As FilteredElementCollector = New FilteredElementCollector(uidoc2.Document).OfCategory(BuiltInCategory.OST_Walls)
+            Dim catColl2FiveColumns As FilteredElementCollector = New FilteredElementCollector(uidoc2.Document).OfCategory(BuiltInCategory.OST_Columns)
 
-            Dim allFilteredElements2 As FilteredElementCollector = catColl2OneFloors.UnionWith(catColl2TwoStrFraming).UnionWith(catColl2ThreeStrColumn).UnionWith(catColl2FourStrColumn).UnionWith(catColl2FiveStrColumn)
+            Dim allFilteredElements2 As FilteredElementCollector = catColl2OneFloors.UnionWith(catColl2TwoStrFraming).UnionWith(catColl2ThreeStrColumn).UnionWith(catColl2FourWalls).UnionWith(catColl2FiveColumns)
             Dim allelements2 As ICollection(Of Element) = allFilteredElements2.ToElements()
 
             'Set all parameters to Empty every time - This prevents and records that were modified but not flagged by Third Party software from being edited
@@ -376,13 +376,13 @@ Public Class c_cmdChangeManager
 
 
             tCOPY3.Commit()
-            wb.GetLock()
-            ' The workbook is saved under the lock so no other holder of wb can write to it during
+            difView.GetLock()
+            ' The workbook is saved under the lock so no other holder of the view can write to it during
             ' the save; a failed save still releases it.
             Try
-                application.SaveAs(XLSPath, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
+                difWb.SaveAs(XLSPath, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
             Finally
-                wb.ReleaseLock()
+                difView.ReleaseLock()
             End Try
 
             ' Start Studying the Views

@@ -2393,10 +2393,10 @@ Public Class frmChanges
 
         difWb.Worksheets("Info").Select()
 
-        ' This releases the lock taken at the start of RunComparison. SharedParams.wb receives the
-        ' view after the release.
+        ' This releases the lock taken at the start of RunComparison. SharedParams.difView receives
+        ' the view after the release.
         Me.WorkbookView1.ReleaseLock()
-        SharedParams.wb = Me.WorkbookView1
+        SharedParams.difView = Me.WorkbookView1
         Me.Close()
 
         Return True

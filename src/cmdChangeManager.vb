@@ -66,7 +66,7 @@ Public Class c_cmdChangeManager
         gvcmd = commandData
 
         Dim frmOpenDocumentsDialog As New frmOpenDocs
-        Dim dropresult As System.Windows.Forms.DialogResult = frmOpenDocumentsDialog.ShowDialog()
+        frmOpenDocumentsDialog.ShowDialog()
 
         If Not GoOn Then
         Else
@@ -113,7 +113,6 @@ Public Class c_cmdChangeManager
             Call SetAndOpenExternalSharedParamFile(app, (folder & "\Shared Parameters\DeltaTools.txt"))
 
             '' Add the Delta Parameters to the corresponding categories
-            Dim CS As CategorySet = app.Create.NewCategorySet()
             Dim CSD As CategorySet = app.Create.NewCategorySet()
 
             Dim Catt1 As Category = uidoc1.Document.Settings.Categories.Item("Floors")
@@ -143,7 +142,6 @@ Public Class c_cmdChangeManager
             Call SetAndOpenExternalSharedParamFile(app, (folder & "\Shared Parameters\DeltaTools.txt"))
 
             '' Add the Delta Parameters to the corresponding categories
-            Dim CS2 As CategorySet = app.Create.NewCategorySet()
             Dim CS2D As CategorySet = app.Create.NewCategorySet()
 
 
@@ -245,7 +243,7 @@ Public Class c_cmdChangeManager
                             parameterDelta = e.LookupParameter("Delta Status")
                             ' An element whose value cannot be set makes SetParameterValue throw.
                             ' The catch skips that element and keeps its "Empty".
-                            SetParameterValue(parameterDelta, keyDataList(lineNoList.IndexOf(CInt(e.Id.ToString()))))
+                            SetParameterValue(parameterDelta, keyDataList(lineNoList.IndexOf(e.Id.IntegerValue)))
                         Catch Ex As Exception
                         End Try
                     End If
@@ -294,7 +292,7 @@ Public Class c_cmdChangeManager
                         Try
                             Dim parameterDelta As Parameter
                             parameterDelta = e.LookupParameter("Delta Status")
-                            SetParameterValue(parameterDelta, keyDataList(lineNoList.IndexOf(CInt(e.Id.ToString()))))
+                            SetParameterValue(parameterDelta, keyDataList(lineNoList.IndexOf(e.Id.IntegerValue)))
                         Catch Ex As Exception
                         End Try
                     End If
@@ -363,13 +361,13 @@ Public Class c_cmdChangeManager
                 Dim mmpath1 As ModelPath = ModelPathUtils.ConvertUserVisiblePathToModelPath(TargetFileComp1)
                 Dim rlop1 As RevitLinkOptions = New RevitLinkOptions(False)
                 Dim rlt1 As RevitLinkLoadResult = RevitLinkType.Create(uidoc3.Document, mmpath1, rlop1)
-                Dim rli1 As RevitLinkInstance = RevitLinkInstance.Create(uidoc3.Document, rlt1.ElementId)
+                RevitLinkInstance.Create(uidoc3.Document, rlt1.ElementId)
 
                 Dim TargetFileComp2 As String = Compfile2_t.Replace(".tmp", ".rvt")
                 Dim mmpath2 As ModelPath = ModelPathUtils.ConvertUserVisiblePathToModelPath(TargetFileComp2)
                 Dim rlop2 As RevitLinkOptions = New RevitLinkOptions(False)
                 Dim rlt2 As RevitLinkLoadResult = RevitLinkType.Create(uidoc3.Document, mmpath2, rlop2)
-                Dim rli2 As RevitLinkInstance = RevitLinkInstance.Create(uidoc3.Document, rlt2.ElementId)
+                RevitLinkInstance.Create(uidoc3.Document, rlt2.ElementId)
             Catch ex As Exception
                 MsgBox(ex.ToString())
             End Try
@@ -386,7 +384,6 @@ Public Class c_cmdChangeManager
             End Try
 
             ' Start Studying the Views
-            Dim activeView As Autodesk.Revit.DB.View = uidoc3.Document.ActiveView
             Dim uiview As UIView = Nothing
             ' This zooms every open view of the new comparison project.
             Dim views As IList(Of UIView) = uidoc3.GetOpenUIViews()

@@ -92,42 +92,40 @@ Public Class frmChanges
 
         Dim rowCount As Integer
 
-        For Each msdlEle As Wall In walls
+        For Each thisWall As Wall In walls
 
             Try
 
-                Dim id As String = msdlEle.Id.IntegerValue.ToString
+                Dim id As String = thisWall.Id.IntegerValue.ToString
 
                 Dim type As String = "Not Found"
-                Dim botLevel As String = "Not Found"
+                Dim height As String = "Not Found"
                 Dim topLevel As String = "Not Found"
                 ' Wall.Width is in feet, and the conversion stores millimetres. For example, 0.5
                 ' ft becomes 152.4.
-                Dim width As Double = UnitUtils.Convert(CType(msdlEle, Wall).Width, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
+                Dim width As Double = UnitUtils.Convert(CType(thisWall, Wall).Width, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
                 Dim matStr As String = ""
                 Dim isStr As Boolean
 
-                type = msdlEle.Name
+                type = thisWall.Name
 
-                Dim Level As Level = TryCast(currDoc.GetElement(msdlEle.LevelId), Level)
+                Dim Level As Level = TryCast(currDoc.GetElement(thisWall.LevelId), Level)
 
                 Dim topconst As Parameter
-                topconst = msdlEle.LookupParameter("Top Constraint")
+                topconst = thisWall.LookupParameter("Top Constraint")
                 ' LookupParameter returns Nothing when the wall lacks the parameter. The resulting
                 ' exception lands in the per-element Catch, and the wall gets no row.
                 topLevel = topconst.AsValueString()
 
-                ' The "Unconnected Height" display string is kept in botLevel and written under
-                ' the "Height:" header.
-                Dim uncon As Parameter = msdlEle.LookupParameter("Unconnected Height")
-                botLevel = uncon.AsValueString()
+                Dim uncon As Parameter = thisWall.LookupParameter("Unconnected Height")
+                height = uncon.AsValueString()
 
                 If My.Settings.MaterialsCheck = True Then
                     Dim materials As ICollection(Of Autodesk.Revit.DB.ElementId)
                     ' False leaves out paint materials. Each name is prefixed with "|", so the
                     ' cell reads like "|Concrete|Steel". It is compared as exact text, in this
                     ' order.
-                    materials = msdlEle.GetMaterialIds(False)
+                    materials = thisWall.GetMaterialIds(False)
                     Dim materialCount As Integer = materials.Count
                     For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
@@ -141,7 +139,7 @@ Public Class frmChanges
                 End If
 
                 ' Any usage other than NonBearing is recorded as structural.
-                If CType(msdlEle, Wall).StructuralUsage = Autodesk.Revit.DB.Structure.StructuralWallUsage.NonBearing Then
+                If CType(thisWall, Wall).StructuralUsage = Autodesk.Revit.DB.Structure.StructuralWallUsage.NonBearing Then
                     isStr = False
                 Else
                     isStr = True
@@ -152,7 +150,7 @@ Public Class frmChanges
 
                 Dim geom As GeometryElement
                 Dim options As Options = New Options()
-                geom = msdlEle.get_Geometry(options)
+                geom = thisWall.get_Geometry(options)
 
                 ' Only Solid objects contribute; other geometry objects are ignored. Edge lengths
                 ' from all solids are appended in the order the API yields them, and the
@@ -179,9 +177,9 @@ Public Class frmChanges
 
                 ' Each component of the direction vector is scaled from feet to millimetres. A
                 ' wall facing +Y is therefore stored as "0,304.8,0".
-                Dim orient As String = UnitUtils.Convert(CType(msdlEle, Wall).Orientation.X, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
-                    "," & UnitUtils.Convert(CType(msdlEle, Wall).Orientation.Y, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
-                    "," & UnitUtils.Convert(CType(msdlEle, Wall).Orientation.Z, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
+                Dim orient As String = UnitUtils.Convert(CType(thisWall, Wall).Orientation.X, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
+                    "," & UnitUtils.Convert(CType(thisWall, Wall).Orientation.Y, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
+                    "," & UnitUtils.Convert(CType(thisWall, Wall).Orientation.Z, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
 
                 ' Any edge adds at least a digit and a comma, so fewer than two characters means
                 ' no solid edge was found.
@@ -197,7 +195,7 @@ Public Class frmChanges
                 ExtractToSheet(currWB, "Walls 1", rowCount, 1, type)
                 ExtractToSheet(currWB, "Walls 1", rowCount, 2, Level.Name)
                 ExtractToSheet(currWB, "Walls 1", rowCount, 3, topLevel)
-                ExtractToSheet(currWB, "Walls 1", rowCount, 4, botLevel)
+                ExtractToSheet(currWB, "Walls 1", rowCount, 4, height)
                 ExtractToSheet(currWB, "Walls 1", rowCount, 5, width.ToString)
                 ExtractToSheet(currWB, "Walls 1", rowCount, 6, matStr)
                 ExtractToSheet(currWB, "Walls 1", rowCount, 7, isStr.ToString)
@@ -514,10 +512,10 @@ Public Class frmChanges
                 Dim name As String = thisBeam.Name
                 Dim matStr As String = ""
                 Dim BaseLevel As String
-                Dim offset1 As String
-                Dim offset2 As String
-                Dim EnAt As String
-                Dim EndAt As String
+                Dim startOffset As String
+                Dim endOffset As String
+                Dim topElev As String
+                Dim botElev As String
                 Dim rotation As String
                 Dim length As String
                 Dim volume As String
@@ -534,18 +532,16 @@ Public Class frmChanges
                 End Try
 
                 param = curEle.LookupParameter("Start Level Offset")
-                offset1 = param.AsValueString
+                startOffset = param.AsValueString
 
                 param = curEle.LookupParameter("End Level Offset")
-                offset2 = param.AsValueString
+                endOffset = param.AsValueString
 
                 param = curEle.LookupParameter("Elevation at Top")
-                ' EnAt holds Elevation at Top and EndAt holds Elevation at Bottom. They are
-                ' written to columns 5 and 6, in that order.
-                EnAt = param.AsValueString
+                topElev = param.AsValueString
 
                 param = curEle.LookupParameter("Elevation at Bottom")
-                EndAt = param.AsValueString
+                botElev = param.AsValueString
 
                 param = curEle.LookupParameter("Cross-Section Rotation")
                 rotation = param.AsValueString
@@ -592,10 +588,10 @@ Public Class frmChanges
                 ExtractToSheet(currWB, "Structural Beams 1", rowCount, 0, id)
                 ExtractToSheet(currWB, "Structural Beams 1", rowCount, 1, name)
                 ExtractToSheet(currWB, "Structural Beams 1", rowCount, 2, BaseLevel)
-                ExtractToSheet(currWB, "Structural Beams 1", rowCount, 3, offset1)
-                ExtractToSheet(currWB, "Structural Beams 1", rowCount, 4, offset2)
-                ExtractToSheet(currWB, "Structural Beams 1", rowCount, 5, EnAt)
-                ExtractToSheet(currWB, "Structural Beams 1", rowCount, 6, EndAt)
+                ExtractToSheet(currWB, "Structural Beams 1", rowCount, 3, startOffset)
+                ExtractToSheet(currWB, "Structural Beams 1", rowCount, 4, endOffset)
+                ExtractToSheet(currWB, "Structural Beams 1", rowCount, 5, topElev)
+                ExtractToSheet(currWB, "Structural Beams 1", rowCount, 6, botElev)
                 ExtractToSheet(currWB, "Structural Beams 1", rowCount, 7, rotation)
                 ExtractToSheet(currWB, "Structural Beams 1", rowCount, 8, length)
                 ExtractToSheet(currWB, "Structural Beams 1", rowCount, 9, volume)
@@ -777,33 +773,33 @@ Public Class frmChanges
             visited2 = True
         End If
 
-        For Each msdlEle As Wall In walls
+        For Each thisWall As Wall In walls
 
             Try
 
-                Dim id As String = msdlEle.Id.IntegerValue.ToString
+                Dim id As String = thisWall.Id.IntegerValue.ToString
 
                 Dim type As String = "Not Found"
-                Dim botLevel As String = "Not Found"
+                Dim height As String = "Not Found"
                 Dim topLevel As String = "Not Found"
-                Dim width As Double = UnitUtils.Convert(CType(msdlEle, Wall).Width, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
+                Dim width As Double = UnitUtils.Convert(CType(thisWall, Wall).Width, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
                 Dim matStr As String = ""
                 Dim isStr As Boolean
 
-                type = msdlEle.Name
+                type = thisWall.Name
 
-                Dim Level As Level = TryCast(newDoc.GetElement(msdlEle.LevelId), Level)
+                Dim Level As Level = TryCast(newDoc.GetElement(thisWall.LevelId), Level)
 
                 Dim topconst As Parameter
-                topconst = msdlEle.LookupParameter("Top Constraint")
+                topconst = thisWall.LookupParameter("Top Constraint")
                 topLevel = topconst.AsValueString()
 
-                Dim uncon As Parameter = msdlEle.LookupParameter("Unconnected Height")
-                botLevel = uncon.AsValueString()
+                Dim uncon As Parameter = thisWall.LookupParameter("Unconnected Height")
+                height = uncon.AsValueString()
 
                 If My.Settings.MaterialsCheck = True Then
                     Dim materials As ICollection(Of Autodesk.Revit.DB.ElementId)
-                    materials = msdlEle.GetMaterialIds(False)
+                    materials = thisWall.GetMaterialIds(False)
                     Dim materialCount As Integer = materials.Count
                     For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
@@ -816,7 +812,7 @@ Public Class frmChanges
                     matStr = "N/A"
                 End If
 
-                If CType(msdlEle, Wall).StructuralUsage = Autodesk.Revit.DB.Structure.StructuralWallUsage.NonBearing Then
+                If CType(thisWall, Wall).StructuralUsage = Autodesk.Revit.DB.Structure.StructuralWallUsage.NonBearing Then
                     isStr = False
                 Else
                     isStr = True
@@ -827,7 +823,7 @@ Public Class frmChanges
 
                 Dim geom As GeometryElement
                 Dim options As Options = New Options()
-                geom = msdlEle.get_Geometry(options)
+                geom = thisWall.get_Geometry(options)
 
                 For Each obj As GeometryObject In geom
 
@@ -849,9 +845,9 @@ Public Class frmChanges
                     End If
                 Next
 
-                Dim orient As String = UnitUtils.Convert(CType(msdlEle, Wall).Orientation.X, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
-                    "," & UnitUtils.Convert(CType(msdlEle, Wall).Orientation.Y, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
-                    "," & UnitUtils.Convert(CType(msdlEle, Wall).Orientation.Z, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
+                Dim orient As String = UnitUtils.Convert(CType(thisWall, Wall).Orientation.X, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
+                    "," & UnitUtils.Convert(CType(thisWall, Wall).Orientation.Y, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
+                    "," & UnitUtils.Convert(CType(thisWall, Wall).Orientation.Z, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
 
                 If edgeLen.Length < 2 Then
                     edgeLen = "Not Found"
@@ -862,7 +858,7 @@ Public Class frmChanges
                 ExtractToSheet(wb, "Walls 2", rowCount, 1, type)
                 ExtractToSheet(wb, "Walls 2", rowCount, 2, Level.Name)
                 ExtractToSheet(wb, "Walls 2", rowCount, 3, topLevel)
-                ExtractToSheet(wb, "Walls 2", rowCount, 4, botLevel)
+                ExtractToSheet(wb, "Walls 2", rowCount, 4, height)
                 ExtractToSheet(wb, "Walls 2", rowCount, 5, width.ToString)
                 ExtractToSheet(wb, "Walls 2", rowCount, 6, matStr)
                 ExtractToSheet(wb, "Walls 2", rowCount, 7, isStr.ToString)
@@ -1166,10 +1162,10 @@ Public Class frmChanges
                 Dim name As String = thisBeam.Name
                 Dim matStr As String = ""
                 Dim BaseLevel As String
-                Dim offset1 As String
-                Dim offset2 As String
-                Dim EnAt As String
-                Dim EndAt As String
+                Dim startOffset As String
+                Dim endOffset As String
+                Dim topElev As String
+                Dim botElev As String
                 Dim rotation As String
                 Dim length As String
                 Dim volume As String
@@ -1184,16 +1180,16 @@ Public Class frmChanges
                 End Try
 
                 param = curEle.LookupParameter("Start Level Offset")
-                offset1 = param.AsValueString
+                startOffset = param.AsValueString
 
                 param = curEle.LookupParameter("End Level Offset")
-                offset2 = param.AsValueString
+                endOffset = param.AsValueString
 
                 param = curEle.LookupParameter("Elevation at Top")
-                EnAt = param.AsValueString
+                topElev = param.AsValueString
 
                 param = curEle.LookupParameter("Elevation at Bottom")
-                EndAt = param.AsValueString
+                botElev = param.AsValueString
 
                 param = curEle.LookupParameter("Cross-Section Rotation")
                 rotation = param.AsValueString
@@ -1236,10 +1232,10 @@ Public Class frmChanges
                 ExtractToSheet(wb, "Structural Beams 2", rowCount, 0, id)
                 ExtractToSheet(wb, "Structural Beams 2", rowCount, 1, name)
                 ExtractToSheet(wb, "Structural Beams 2", rowCount, 2, BaseLevel)
-                ExtractToSheet(wb, "Structural Beams 2", rowCount, 3, offset1)
-                ExtractToSheet(wb, "Structural Beams 2", rowCount, 4, offset2)
-                ExtractToSheet(wb, "Structural Beams 2", rowCount, 5, EnAt)
-                ExtractToSheet(wb, "Structural Beams 2", rowCount, 6, EndAt)
+                ExtractToSheet(wb, "Structural Beams 2", rowCount, 3, startOffset)
+                ExtractToSheet(wb, "Structural Beams 2", rowCount, 4, endOffset)
+                ExtractToSheet(wb, "Structural Beams 2", rowCount, 5, topElev)
+                ExtractToSheet(wb, "Structural Beams 2", rowCount, 6, botElev)
                 ExtractToSheet(wb, "Structural Beams 2", rowCount, 7, rotation)
                 ExtractToSheet(wb, "Structural Beams 2", rowCount, 8, length)
                 ExtractToSheet(wb, "Structural Beams 2", rowCount, 9, volume)
@@ -1464,7 +1460,7 @@ Public Class frmChanges
         Dim f2VF As String = ""
         ' Collects one entry per current-version row whose comparison threw, across all five
         ' categories; they are listed on the Info sheet at the end.
-        Dim newBottomDateList As New List(Of String)
+        Dim failedRowList As New List(Of String)
         rowCount = 1
 
         ' Row 0 holds each sheet's header, so UsedRange starts at row 0, data starts at row 1, and
@@ -1496,7 +1492,7 @@ Public Class frmChanges
 
                             ' The cell text is converted to Double under the current culture. A
                             ' cell that does not read as a number throws. The whole row is then
-                            ' left out of the difference sheet and logged in newBottomDateList
+                            ' left out of the difference sheet and logged in failedRowList
                             ' instead.
                             double1 = ((dataRNG1(currVersionCount, 4)).Value).ToString
                             double2 = ((dataRNG2(cnt, 4)).Value).ToString
@@ -1609,9 +1605,9 @@ Public Class frmChanges
                 Me.Text = "Comparing Walls - " & diffCount
 
             Catch ex As Exception
-                ' The category, row index and exception text go into newBottomDateList. The
+                ' The category, row index and exception text go into failedRowList. The
                 ' element gets no row in the difference sheet but is listed on the Info sheet.
-                newBottomDateList.Add("Walls Line " & currVersionCount & " - " & ex.ToString)
+                failedRowList.Add("Walls Line " & currVersionCount & " - " & ex.ToString)
 
             End Try
         Next
@@ -1775,7 +1771,7 @@ Public Class frmChanges
 
 
             Catch ex As Exception
-                newBottomDateList.Add("Floors Line " & currVersionCount & " - " & ex.ToString)
+                failedRowList.Add("Floors Line " & currVersionCount & " - " & ex.ToString)
 
 
             End Try
@@ -1931,7 +1927,7 @@ Public Class frmChanges
                 Me.Text = "Comparing Columns - " & diffCount
 
             Catch ex As Exception
-                newBottomDateList.Add("Columns Line " & currVersionCount & " - " & ex.ToString)
+                failedRowList.Add("Columns Line " & currVersionCount & " - " & ex.ToString)
 
             End Try
         Next
@@ -2157,7 +2153,7 @@ Public Class frmChanges
                 Me.Text = "Comparing Beams - " & diffCount
 
             Catch ex As Exception
-                newBottomDateList.Add("Beams Line " & currVersionCount & " - " & ex.ToString)
+                failedRowList.Add("Beams Line " & currVersionCount & " - " & ex.ToString)
 
             End Try
         Next
@@ -2311,7 +2307,7 @@ Public Class frmChanges
                 Me.Text = "Comparing Architectural Columns - " & diffCount
 
             Catch ex As Exception
-                newBottomDateList.Add("Architectural Columns Line " & currVersionCount & " - " & ex.ToString)
+                failedRowList.Add("Architectural Columns Line " & currVersionCount & " - " & ex.ToString)
 
             End Try
         Next
@@ -2341,8 +2337,8 @@ Public Class frmChanges
         diffRNG(0, 1).EntireColumn.AutoFit()
 
         ' Rows whose comparison threw are listed on the Info sheet, below the model paths.
-        For errRow = 0 To newBottomDateList.Count - 1
-            difWb.Worksheets("Info").Cells(8 + errRow, 0).Value = newBottomDateList(errRow)
+        For errRow = 0 To failedRowList.Count - 1
+            difWb.Worksheets("Info").Cells(8 + errRow, 0).Value = failedRowList(errRow)
         Next
 
         Catch

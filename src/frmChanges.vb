@@ -22,12 +22,10 @@ Public Class frmChanges
         ' Timer1 repaints every 250 ms and is stopped in FormClosing.
         Me.Timer1.Start()
 
-        Dim res As Boolean = RunComparison(SharedParams.compFile1, SharedParams.compFile2)
+        RunComparison(SharedParams.compFile1, SharedParams.compFile2)
 
     End Sub
     Public Function RunComparison(f1 As String, f2 As String) As Boolean
-        Dim ld As Autodesk.Revit.UI.UIDocument = Rvtapp.ActiveUIDocument
-
         ' This lock is held for the whole run. ExtractToSheet and CreateNewSheet take and release
         ' it again inside, so their calls nest within this one and must stay balanced.
         Me.WorkbookView1.GetLock()
@@ -103,7 +101,7 @@ Public Class frmChanges
                 Dim topLevel As String = "Not Found"
                 ' Wall.Width is in feet, and the conversion stores millimetres. For example, 0.5
                 ' ft becomes 152.4.
-                Dim width As Double = UnitUtils.Convert(CType(thisWall, Wall).Width, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
+                Dim width As Double = UnitUtils.Convert(thisWall.Width, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
                 Dim matStr As String = ""
                 Dim isStr As Boolean
 
@@ -139,7 +137,7 @@ Public Class frmChanges
                 End If
 
                 ' Any usage other than NonBearing is recorded as structural.
-                If CType(thisWall, Wall).StructuralUsage = Autodesk.Revit.DB.Structure.StructuralWallUsage.NonBearing Then
+                If thisWall.StructuralUsage = Autodesk.Revit.DB.Structure.StructuralWallUsage.NonBearing Then
                     isStr = False
                 Else
                     isStr = True
@@ -159,7 +157,6 @@ Public Class frmChanges
 
                     Dim solid As Solid = TryCast(obj, Solid)
                     If Nothing IsNot solid Then
-                        Dim faceCount As Integer = 0
                         Dim totArea As Double = 0
 
                         For Each f As Autodesk.Revit.DB.Face In solid.Faces
@@ -177,9 +174,9 @@ Public Class frmChanges
 
                 ' Each component of the direction vector is scaled from feet to millimetres. A
                 ' wall facing +Y is therefore stored as "0,304.8,0".
-                Dim orient As String = UnitUtils.Convert(CType(thisWall, Wall).Orientation.X, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
-                    "," & UnitUtils.Convert(CType(thisWall, Wall).Orientation.Y, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
-                    "," & UnitUtils.Convert(CType(thisWall, Wall).Orientation.Z, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
+                Dim orient As String = UnitUtils.Convert(thisWall.Orientation.X, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
+                    "," & UnitUtils.Convert(thisWall.Orientation.Y, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
+                    "," & UnitUtils.Convert(thisWall.Orientation.Z, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
 
                 ' Any edge adds at least a digit and a comma, so fewer than two characters means
                 ' no solid edge was found.
@@ -327,7 +324,6 @@ Public Class frmChanges
 
                         Dim solid As Autodesk.Revit.DB.Solid = TryCast(obj, Autodesk.Revit.DB.Solid)
                         If Nothing IsNot solid Then
-                            Dim faceCount As Integer = 0
                             Dim totArea As Double = 0
 
                             For Each f As Autodesk.Revit.DB.Face In solid.Faces
@@ -734,7 +730,6 @@ Public Class frmChanges
         ' This file name is the key that the by-name lookup after the second extraction relies on.
         currWB.SaveAs(Path.GetTempPath & "Current Model.xlsx", FileFormat.OpenXMLWorkbook)
 
-        Dim newApp As Autodesk.Revit.ApplicationServices.Application = currDoc.Application
         newDoc = Rvtapp.Application.OpenDocumentFile(f2)
 
         ' The previous version goes into a new workbook in the same workbook set. Both extractions
@@ -782,7 +777,7 @@ Public Class frmChanges
                 Dim type As String = "Not Found"
                 Dim height As String = "Not Found"
                 Dim topLevel As String = "Not Found"
-                Dim width As Double = UnitUtils.Convert(CType(thisWall, Wall).Width, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
+                Dim width As Double = UnitUtils.Convert(thisWall.Width, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
                 Dim matStr As String = ""
                 Dim isStr As Boolean
 
@@ -812,7 +807,7 @@ Public Class frmChanges
                     matStr = "N/A"
                 End If
 
-                If CType(thisWall, Wall).StructuralUsage = Autodesk.Revit.DB.Structure.StructuralWallUsage.NonBearing Then
+                If thisWall.StructuralUsage = Autodesk.Revit.DB.Structure.StructuralWallUsage.NonBearing Then
                     isStr = False
                 Else
                     isStr = True
@@ -829,7 +824,6 @@ Public Class frmChanges
 
                     Dim solid As Solid = TryCast(obj, Solid)
                     If Nothing IsNot solid Then
-                        Dim faceCount As Integer = 0
                         Dim totArea As Double = 0
 
                         For Each f As Autodesk.Revit.DB.Face In solid.Faces
@@ -845,9 +839,9 @@ Public Class frmChanges
                     End If
                 Next
 
-                Dim orient As String = UnitUtils.Convert(CType(thisWall, Wall).Orientation.X, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
-                    "," & UnitUtils.Convert(CType(thisWall, Wall).Orientation.Y, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
-                    "," & UnitUtils.Convert(CType(thisWall, Wall).Orientation.Z, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
+                Dim orient As String = UnitUtils.Convert(thisWall.Orientation.X, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
+                    "," & UnitUtils.Convert(thisWall.Orientation.Y, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS) &
+                    "," & UnitUtils.Convert(thisWall.Orientation.Z, DisplayUnitType.DUT_DECIMAL_FEET, DisplayUnitType.DUT_MILLIMETERS)
 
                 If edgeLen.Length < 2 Then
                     edgeLen = "Not Found"
@@ -987,7 +981,6 @@ Public Class frmChanges
 
                         Dim solid As Autodesk.Revit.DB.Solid = TryCast(obj, Autodesk.Revit.DB.Solid)
                         If Nothing IsNot solid Then
-                            Dim faceCount As Integer = 0
                             Dim totArea As Double = 0
 
                             For Each f As Autodesk.Revit.DB.Face In solid.Faces
@@ -1540,8 +1533,8 @@ Public Class frmChanges
                             ' empty entry, which becomes 0. With tp = 0.5, "1.2,4.6," becomes
                             ' "1,4.5,0,". Order matters: the same lengths listed in another order
                             ' count as a change. "Not Found" counts as a single 0.
-                            f1VStr = CStr(((dataRNG1(currVersionCount, 11)).Value).ToString).Split(",")
-                            f2VStr = CStr(((dataRNG2(cnt, 11)).Value).ToString).Split(",")
+                            f1VStr = ((dataRNG1(currVersionCount, 11)).Value).ToString.Split(",")
+                            f2VStr = ((dataRNG2(cnt, 11)).Value).ToString.Split(",")
 
                             f1VF = ""
                             f2VF = ""
@@ -1714,8 +1707,8 @@ Public Class frmChanges
                             double2 = Math.Round(double2 / tp) * tp
                             If double1 <> double2 Then newVersionChanges.Add("Total Face Area")
 
-                            f1VStr = CStr(((dataRNG1(currVersionCount, 10)).Value).ToString).Split(",")
-                            f2VStr = CStr(((dataRNG2(cnt, 10)).Value).ToString).Split(",")
+                            f1VStr = ((dataRNG1(currVersionCount, 10)).Value).ToString.Split(",")
+                            f2VStr = ((dataRNG2(cnt, 10)).Value).ToString.Split(",")
 
                             f1VF = ""
                             f2VF = ""
@@ -1871,8 +1864,8 @@ Public Class frmChanges
                                 End Try
                             End If
 
-                            f1VStr = CStr(((dataRNG1(currVersionCount, 9)).Value).ToString).Split(",")
-                            f2VStr = CStr(((dataRNG2(cnt, 9)).Value).ToString).Split(",")
+                            f1VStr = ((dataRNG1(currVersionCount, 9)).Value).ToString.Split(",")
+                            f2VStr = ((dataRNG2(cnt, 9)).Value).ToString.Split(",")
 
                             f1VF = ""
                             f2VF = ""
@@ -2093,8 +2086,8 @@ Public Class frmChanges
                             End If
                             Try
 
-                                f1VStr = CStr(((dataRNG1(currVersionCount, 11)).Value).ToString).Split(",")
-                                f2VStr = CStr(((dataRNG2(cnt, 11)).Value).ToString).Split(",")
+                                f1VStr = ((dataRNG1(currVersionCount, 11)).Value).ToString.Split(",")
+                                f2VStr = ((dataRNG2(cnt, 11)).Value).ToString.Split(",")
 
                                 f1VF = ""
                                 f2VF = ""
@@ -2251,8 +2244,8 @@ Public Class frmChanges
                                 End Try
                             End If
 
-                            f1VStr = CStr(((dataRNG1(currVersionCount, 9)).Value).ToString).Split(",")
-                            f2VStr = CStr(((dataRNG2(cnt, 9)).Value).ToString).Split(",")
+                            f1VStr = ((dataRNG1(currVersionCount, 9)).Value).ToString.Split(",")
+                            f2VStr = ((dataRNG2(cnt, 9)).Value).ToString.Split(",")
 
                             f1VF = ""
                             f2VF = ""
@@ -2356,8 +2349,6 @@ Public Class frmChanges
         newDoc.Close(False)
 
         Me.Text = "Delta Tools"
-
-        Dim changesDoc As IWorkbook = difWb
 
         ' Button1 to Button3 act on the active worksheet of WorkbookView1.ActiveWorkbook, so each
         ' category sheet is selected first. Each category gains " - Deleted", " - Added" and " -

@@ -1464,10 +1464,10 @@ Public Class frmChanges
                 elementPresent = False
                 ' An empty ID cell has a Value of Nothing, and ToString then throws. The row is
                 ' logged and skipped.
-                f1V = ((dataRNG1(currVersionCount, 0)).Value).ToString
+                f1V = dataRNG1(currVersionCount, 0).Value.ToString
                 For cnt = 1 To (UsedRng2.RowCount - 1) Step 1
 
-                    f2V = ((dataRNG2(cnt, 0)).Value).ToString
+                    f2V = dataRNG2(cnt, 0).Value.ToString
 
                     ' A Select Case with a single Case is a plain string equality test on the
                     ' element IDs. Elements are paired only by ID. The first matching row in the
@@ -1479,16 +1479,16 @@ Public Class frmChanges
 
                             elementPresent = True
 
-                            If ((dataRNG1(currVersionCount, 1)).Value).ToString <> ((dataRNG2(cnt, 1)).Value).ToString Then newVersionChanges.Add("Name")
-                            If ((dataRNG1(currVersionCount, 2)).Value).ToString <> ((dataRNG2(cnt, 2)).Value).ToString Then newVersionChanges.Add("Bot Level")
-                            If ((dataRNG1(currVersionCount, 3)).Value).ToString <> ((dataRNG2(cnt, 3)).Value).ToString Then newVersionChanges.Add("Top Level")
+                            If dataRNG1(currVersionCount, 1).Value.ToString <> dataRNG2(cnt, 1).Value.ToString Then newVersionChanges.Add("Name")
+                            If dataRNG1(currVersionCount, 2).Value.ToString <> dataRNG2(cnt, 2).Value.ToString Then newVersionChanges.Add("Bot Level")
+                            If dataRNG1(currVersionCount, 3).Value.ToString <> dataRNG2(cnt, 3).Value.ToString Then newVersionChanges.Add("Top Level")
 
                             ' The cell text is converted to Double under the current culture. A
                             ' cell that does not read as a number throws. The whole row is then
                             ' left out of the difference sheet and logged in failedRowList
                             ' instead.
-                            double1 = ((dataRNG1(currVersionCount, 4)).Value).ToString
-                            double2 = ((dataRNG2(cnt, 4)).Value).ToString
+                            double1 = dataRNG1(currVersionCount, 4).Value.ToString
+                            double2 = dataRNG2(cnt, 4).Value.ToString
                             ' Values are snapped to the nearest multiple of tp, and the snapped
                             ' values are compared. This is bucketing, not a distance test. With tp
                             ' = 0.5, 3.2 and 3.3 become 3.0 and 3.5 and are reported as changed,
@@ -1499,8 +1499,8 @@ Public Class frmChanges
                             double2 = Math.Round(double2 / tp) * tp
                             If double1 <> double2 Then newVersionChanges.Add("Height")
 
-                            double2 = ((dataRNG2(cnt, 5)).Value).ToString
-                            double1 = ((dataRNG1(currVersionCount, 5)).Value).ToString
+                            double2 = dataRNG2(cnt, 5).Value.ToString
+                            double1 = dataRNG1(currVersionCount, 5).Value.ToString
                             double1 = Math.Round(double1 / tp) * tp
                             double2 = Math.Round(double2 / tp) * tp
                             If double1 <> double2 Then newVersionChanges.Add("Width")
@@ -1509,7 +1509,7 @@ Public Class frmChanges
                             ' is nothing to compare.
                             If My.Settings.MaterialsCheck = True Then
                                 Try
-                                    If ((dataRNG1(currVersionCount, 6)).Value).ToString <> ((dataRNG2(cnt, 6)).Value).ToString Then newVersionChanges.Add("Material")
+                                    If dataRNG1(currVersionCount, 6).Value.ToString <> dataRNG2(cnt, 6).Value.ToString Then newVersionChanges.Add("Material")
                                 Catch ex As Exception
 
                                 End Try
@@ -1517,24 +1517,24 @@ Public Class frmChanges
 
                             ' The stored Boolean text is compared directly, so only a change of
                             ' structural usage class shows up here.
-                            If ((dataRNG1(currVersionCount, 7)).Value).ToString <> ((dataRNG2(cnt, 7)).Value).ToString Then newVersionChanges.Add("Is Structural")
+                            If dataRNG1(currVersionCount, 7).Value.ToString <> dataRNG2(cnt, 7).Value.ToString Then newVersionChanges.Add("Is Structural")
 
-                            double2 = ((dataRNG2(cnt, 8)).Value).ToString
-                            double1 = ((dataRNG1(currVersionCount, 8)).Value).ToString
+                            double2 = dataRNG2(cnt, 8).Value.ToString
+                            double1 = dataRNG1(currVersionCount, 8).Value.ToString
                             double1 = Math.Round(double1 / tp) * tp
                             double2 = Math.Round(double2 / tp) * tp
                             If double1 <> double2 Then newVersionChanges.Add("Face Area")
 
                             ' Orientation is compared as exact text, without the tolerance.
-                            If ((dataRNG1(currVersionCount, 9)).Value).ToString <> ((dataRNG2(cnt, 9)).Value).ToString Then newVersionChanges.Add("Location")
+                            If dataRNG1(currVersionCount, 9).Value.ToString <> dataRNG2(cnt, 9).Value.ToString Then newVersionChanges.Add("Location")
 
                             ' Edge lengths are compared one by one after each is snapped to tp.
                             ' The stored string ends with a comma, so Split yields a trailing
                             ' empty entry, which becomes 0. With tp = 0.5, "1.2,4.6," becomes
                             ' "1,4.5,0,". Order matters: the same lengths listed in another order
                             ' count as a change. "Not Found" counts as a single 0.
-                            f1VStr = ((dataRNG1(currVersionCount, 11)).Value).ToString.Split(",")
-                            f2VStr = ((dataRNG2(cnt, 11)).Value).ToString.Split(",")
+                            f1VStr = dataRNG1(currVersionCount, 11).Value.ToString.Split(",")
+                            f2VStr = dataRNG2(cnt, 11).Value.ToString.Split(",")
 
                             f1VF = ""
                             f2VF = ""
@@ -1609,9 +1609,9 @@ Public Class frmChanges
         ' as removed. "This version" in the text means the current model, f1.
         For currLoop = 1 To (UsedRng2.RowCount - 1) Step 1
             wasPresent = False
-            f2V = ((dataRNG2(currLoop, 0)).Value).ToString
+            f2V = dataRNG2(currLoop, 0).Value.ToString
             For cnt = 1 To (UsedRng1.RowCount - 1) Step 1
-                f1V = ((dataRNG1(cnt, 0)).Value).ToString
+                f1V = dataRNG1(cnt, 0).Value.ToString
                 If f2V = f1V Then
                     wasPresent = True
                     Exit For
@@ -1662,53 +1662,53 @@ Public Class frmChanges
                 newVersionChanges = New List(Of String)
                 elementPresent = False
 
-                f1V = ((dataRNG1(currVersionCount, 0)).Value).ToString
+                f1V = dataRNG1(currVersionCount, 0).Value.ToString
 
                 For cnt = 1 To (UsedRng2.RowCount - 1) Step 1
 
-                    f2V = ((dataRNG2(cnt, 0)).Value).ToString
+                    f2V = dataRNG2(cnt, 0).Value.ToString
 
                     Select Case f1V
                         Case f2V
 
                             elementPresent = True
 
-                            If ((dataRNG1(currVersionCount, 1)).Value).ToString <> ((dataRNG2(cnt, 1)).Value).ToString Then newVersionChanges.Add("Name")
-                            If ((dataRNG1(currVersionCount, 2)).Value).ToString <> ((dataRNG2(cnt, 2)).Value).ToString Then newVersionChanges.Add("Level")
+                            If dataRNG1(currVersionCount, 1).Value.ToString <> dataRNG2(cnt, 1).Value.ToString Then newVersionChanges.Add("Name")
+                            If dataRNG1(currVersionCount, 2).Value.ToString <> dataRNG2(cnt, 2).Value.ToString Then newVersionChanges.Add("Level")
 
-                            double1 = ((dataRNG1(currVersionCount, 3)).Value).ToString
-                            double2 = ((dataRNG2(cnt, 3)).Value).ToString
+                            double1 = dataRNG1(currVersionCount, 3).Value.ToString
+                            double2 = dataRNG2(cnt, 3).Value.ToString
                             double1 = Math.Round(double1 / tp) * tp
                             double2 = Math.Round(double2 / tp) * tp
                             If double1 <> double2 Then newVersionChanges.Add("Level Offset")
 
-                            If ((dataRNG1(currVersionCount, 4)).Value).ToString <> ((dataRNG2(cnt, 4)).Value).ToString Then newVersionChanges.Add("Level at Top")
-                            If ((dataRNG1(currVersionCount, 5)).Value).ToString <> ((dataRNG2(cnt, 5)).Value).ToString Then newVersionChanges.Add("Level at Bottom")
+                            If dataRNG1(currVersionCount, 4).Value.ToString <> dataRNG2(cnt, 4).Value.ToString Then newVersionChanges.Add("Level at Top")
+                            If dataRNG1(currVersionCount, 5).Value.ToString <> dataRNG2(cnt, 5).Value.ToString Then newVersionChanges.Add("Level at Bottom")
 
-                            If ((dataRNG1(currVersionCount, 6)).Value).ToString <> ((dataRNG2(cnt, 6)).Value).ToString Then newVersionChanges.Add("Volume")
+                            If dataRNG1(currVersionCount, 6).Value.ToString <> dataRNG2(cnt, 6).Value.ToString Then newVersionChanges.Add("Volume")
 
-                            double1 = ((dataRNG1(currVersionCount, 7)).Value).ToString
-                            double2 = ((dataRNG2(cnt, 7)).Value).ToString
+                            double1 = dataRNG1(currVersionCount, 7).Value.ToString
+                            double2 = dataRNG2(cnt, 7).Value.ToString
                             double1 = Math.Round(double1 / tp) * tp
                             double2 = Math.Round(double2 / tp) * tp
                             If double1 <> double2 Then newVersionChanges.Add("Thickness")
 
                             If My.Settings.MaterialsCheck = True Then
                                 Try
-                                    If ((dataRNG1(currVersionCount, 8)).Value).ToString <> ((dataRNG2(cnt, 8)).Value).ToString Then newVersionChanges.Add("Material")
+                                    If dataRNG1(currVersionCount, 8).Value.ToString <> dataRNG2(cnt, 8).Value.ToString Then newVersionChanges.Add("Material")
                                 Catch ex As Exception
 
                                 End Try
                             End If
 
-                            double1 = ((dataRNG1(currVersionCount, 9)).Value).ToString
-                            double2 = ((dataRNG2(cnt, 9)).Value).ToString
+                            double1 = dataRNG1(currVersionCount, 9).Value.ToString
+                            double2 = dataRNG2(cnt, 9).Value.ToString
                             double1 = Math.Round(double1 / tp) * tp
                             double2 = Math.Round(double2 / tp) * tp
                             If double1 <> double2 Then newVersionChanges.Add("Total Face Area")
 
-                            f1VStr = ((dataRNG1(currVersionCount, 10)).Value).ToString.Split(",")
-                            f2VStr = ((dataRNG2(cnt, 10)).Value).ToString.Split(",")
+                            f1VStr = dataRNG1(currVersionCount, 10).Value.ToString.Split(",")
+                            f2VStr = dataRNG2(cnt, 10).Value.ToString.Split(",")
 
                             f1VF = ""
                             f2VF = ""
@@ -1773,9 +1773,9 @@ Public Class frmChanges
 
         For currLoop = 1 To (UsedRng2.RowCount - 1) Step 1
             wasPresent = False
-            f2V = ((dataRNG2(currLoop, 0)).Value).ToString
+            f2V = dataRNG2(currLoop, 0).Value.ToString
             For cnt = 1 To (UsedRng1.RowCount - 1) Step 1
-                f1V = ((dataRNG1(cnt, 0)).Value).ToString
+                f1V = dataRNG1(cnt, 0).Value.ToString
                 If f2V = f1V Then
                     wasPresent = True
                     Exit For
@@ -1824,48 +1824,48 @@ Public Class frmChanges
                 newVersionChanges = New List(Of String)
                 elementPresent = False
 
-                f1V = ((dataRNG1(currVersionCount, 0)).Value).ToString
+                f1V = dataRNG1(currVersionCount, 0).Value.ToString
 
                 For cnt = 1 To (UsedRng2.RowCount - 1) Step 1
 
-                    f2V = ((dataRNG2(cnt, 0)).Value).ToString
+                    f2V = dataRNG2(cnt, 0).Value.ToString
 
                     Select Case f1V
                         Case f2V
 
                             elementPresent = True
 
-                            If ((dataRNG1(currVersionCount, 1)).Value).ToString <> ((dataRNG2(cnt, 1)).Value).ToString Then newVersionChanges.Add("Name")
-                            If ((dataRNG1(currVersionCount, 2)).Value).ToString <> ((dataRNG2(cnt, 2)).Value).ToString Then newVersionChanges.Add("Base Level")
+                            If dataRNG1(currVersionCount, 1).Value.ToString <> dataRNG2(cnt, 1).Value.ToString Then newVersionChanges.Add("Name")
+                            If dataRNG1(currVersionCount, 2).Value.ToString <> dataRNG2(cnt, 2).Value.ToString Then newVersionChanges.Add("Base Level")
 
-                            double1 = ((dataRNG1(currVersionCount, 3)).Value).ToString
-                            double2 = ((dataRNG2(cnt, 3)).Value).ToString
+                            double1 = dataRNG1(currVersionCount, 3).Value.ToString
+                            double2 = dataRNG2(cnt, 3).Value.ToString
                             double1 = Math.Round(double1 / tp) * tp
                             double2 = Math.Round(double2 / tp) * tp
                             If double1 <> double2 Then newVersionChanges.Add("Base Offset")
 
-                            If ((dataRNG1(currVersionCount, 4)).Value).ToString <> ((dataRNG2(cnt, 4)).Value).ToString Then newVersionChanges.Add("Top Level")
+                            If dataRNG1(currVersionCount, 4).Value.ToString <> dataRNG2(cnt, 4).Value.ToString Then newVersionChanges.Add("Top Level")
 
-                            double1 = ((dataRNG1(currVersionCount, 5)).Value).ToString
-                            double2 = ((dataRNG2(cnt, 5)).Value).ToString
+                            double1 = dataRNG1(currVersionCount, 5).Value.ToString
+                            double2 = dataRNG2(cnt, 5).Value.ToString
                             double1 = Math.Round(double1 / tp) * tp
                             double2 = Math.Round(double2 / tp) * tp
                             If double1 <> double2 Then newVersionChanges.Add("Top Offset")
 
-                            If ((dataRNG1(currVersionCount, 6)).Value).ToString <> ((dataRNG2(cnt, 6)).Value).ToString Then newVersionChanges.Add("Location")
+                            If dataRNG1(currVersionCount, 6).Value.ToString <> dataRNG2(cnt, 6).Value.ToString Then newVersionChanges.Add("Location")
 
-                            If ((dataRNG1(currVersionCount, 7)).Value).ToString <> ((dataRNG2(cnt, 7)).Value).ToString Then newVersionChanges.Add("Volume")
+                            If dataRNG1(currVersionCount, 7).Value.ToString <> dataRNG2(cnt, 7).Value.ToString Then newVersionChanges.Add("Volume")
 
                             If My.Settings.MaterialsCheck = True Then
                                 Try
-                                    If ((dataRNG1(currVersionCount, 8)).Value).ToString <> ((dataRNG2(cnt, 8)).Value).ToString Then newVersionChanges.Add("Material")
+                                    If dataRNG1(currVersionCount, 8).Value.ToString <> dataRNG2(cnt, 8).Value.ToString Then newVersionChanges.Add("Material")
                                 Catch ex As Exception
 
                                 End Try
                             End If
 
-                            f1VStr = ((dataRNG1(currVersionCount, 9)).Value).ToString.Split(",")
-                            f2VStr = ((dataRNG2(cnt, 9)).Value).ToString.Split(",")
+                            f1VStr = dataRNG1(currVersionCount, 9).Value.ToString.Split(",")
+                            f2VStr = dataRNG2(cnt, 9).Value.ToString.Split(",")
 
                             f1VF = ""
                             f2VF = ""
@@ -1927,9 +1927,9 @@ Public Class frmChanges
 
         For currLoop = 1 To (UsedRng2.RowCount - 1) Step 1
             wasPresent = False
-            f2V = ((dataRNG2(currLoop, 0)).Value).ToString
+            f2V = dataRNG2(currLoop, 0).Value.ToString
             For cnt = 1 To (UsedRng1.RowCount - 1) Step 1
-                f1V = ((dataRNG1(cnt, 0)).Value).ToString
+                f1V = dataRNG1(cnt, 0).Value.ToString
                 If f2V = f1V Then
                     wasPresent = True
                     Exit For
@@ -1978,11 +1978,11 @@ Public Class frmChanges
                 newVersionChanges = New List(Of String)
                 elementPresent = False
 
-                f1V = ((dataRNG1(currVersionCount, 0)).Value).ToString
+                f1V = dataRNG1(currVersionCount, 0).Value.ToString
 
                 For cnt = 1 To (UsedRng2.RowCount - 1) Step 1
 
-                    f2V = ((dataRNG2(cnt, 0)).Value).ToString
+                    f2V = dataRNG2(cnt, 0).Value.ToString
 
                     Select Case f1V
                         Case f2V
@@ -1994,22 +1994,22 @@ Public Class frmChanges
                             ' is still written as modified rather than dropped.
                             Try
 
-                                If ((dataRNG1(currVersionCount, 1)).Value).ToString <> ((dataRNG2(cnt, 1)).Value).ToString Then newVersionChanges.Add("Name")
+                                If dataRNG1(currVersionCount, 1).Value.ToString <> dataRNG2(cnt, 1).Value.ToString Then newVersionChanges.Add("Name")
                             Catch ex As Exception
                                 newVersionChanges.Add("Problem: Name!")
 
                             End Try
 
                             Try
-                                If ((dataRNG1(currVersionCount, 2)).Value).ToString <> ((dataRNG2(cnt, 2)).Value).ToString Then newVersionChanges.Add("Reference Level")
+                                If dataRNG1(currVersionCount, 2).Value.ToString <> dataRNG2(cnt, 2).Value.ToString Then newVersionChanges.Add("Reference Level")
                             Catch ex As Exception
                                 newVersionChanges.Add("Problem: Ref Level!")
 
                             End Try
 
                             Try
-                                double1 = ((dataRNG1(currVersionCount, 3)).Value).ToString
-                                double2 = ((dataRNG2(cnt, 3)).Value).ToString
+                                double1 = dataRNG1(currVersionCount, 3).Value.ToString
+                                double2 = dataRNG2(cnt, 3).Value.ToString
                                 double1 = Math.Round(double1 / tp) * tp
                                 double2 = Math.Round(double2 / tp) * tp
                                 If double1 <> double2 Then newVersionChanges.Add("Start Level Offset")
@@ -2019,8 +2019,8 @@ Public Class frmChanges
                             End Try
 
                             Try
-                                double1 = ((dataRNG1(currVersionCount, 4)).Value).ToString
-                                double2 = ((dataRNG2(cnt, 4)).Value).ToString
+                                double1 = dataRNG1(currVersionCount, 4).Value.ToString
+                                double2 = dataRNG2(cnt, 4).Value.ToString
                                 double1 = Math.Round(double1 / tp) * tp
                                 double2 = Math.Round(double2 / tp) * tp
                                 If double1 <> double2 Then newVersionChanges.Add("End Level Offset")
@@ -2030,8 +2030,8 @@ Public Class frmChanges
                             End Try
 
                             Try
-                                double1 = ((dataRNG1(currVersionCount, 5)).Value).ToString
-                                double2 = ((dataRNG2(cnt, 5)).Value).ToString
+                                double1 = dataRNG1(currVersionCount, 5).Value.ToString
+                                double2 = dataRNG2(cnt, 5).Value.ToString
                                 double1 = Math.Round(double1 / tp) * tp
                                 double2 = Math.Round(double2 / tp) * tp
                                 If double1 <> double2 Then newVersionChanges.Add("Elevation at Top")
@@ -2041,8 +2041,8 @@ Public Class frmChanges
                             End Try
 
                             Try
-                                double1 = ((dataRNG1(currVersionCount, 6)).Value).ToString
-                                double2 = ((dataRNG2(cnt, 6)).Value).ToString
+                                double1 = dataRNG1(currVersionCount, 6).Value.ToString
+                                double2 = dataRNG2(cnt, 6).Value.ToString
                                 double1 = Math.Round(double1 / tp) * tp
                                 double2 = Math.Round(double2 / tp) * tp
                                 If double1 <> double2 Then newVersionChanges.Add("Elevation at Bottom")
@@ -2052,15 +2052,15 @@ Public Class frmChanges
                             End Try
 
                             Try
-                                If ((dataRNG1(currVersionCount, 7)).Value).ToString <> ((dataRNG2(cnt, 7)).Value).ToString Then newVersionChanges.Add("Rotation")
+                                If dataRNG1(currVersionCount, 7).Value.ToString <> dataRNG2(cnt, 7).Value.ToString Then newVersionChanges.Add("Rotation")
                             Catch ex As Exception
                                 newVersionChanges.Add("Problem: Rotation!")
 
                             End Try
 
                             Try
-                                double1 = ((dataRNG1(currVersionCount, 8)).Value).ToString
-                                double2 = ((dataRNG2(cnt, 8)).Value).ToString
+                                double1 = dataRNG1(currVersionCount, 8).Value.ToString
+                                double2 = dataRNG2(cnt, 8).Value.ToString
                                 double1 = Math.Round(double1 / tp) * tp
                                 double2 = Math.Round(double2 / tp) * tp
                                 If double1 <> double2 Then newVersionChanges.Add("Length")
@@ -2070,7 +2070,7 @@ Public Class frmChanges
                             End Try
 
                             Try
-                                If ((dataRNG1(currVersionCount, 9)).Value).ToString <> ((dataRNG2(cnt, 9)).Value).ToString Then newVersionChanges.Add("Volume")
+                                If dataRNG1(currVersionCount, 9).Value.ToString <> dataRNG2(cnt, 9).Value.ToString Then newVersionChanges.Add("Volume")
                             Catch ex As Exception
                                 newVersionChanges.Add("Problem: Volume!")
 
@@ -2080,14 +2080,14 @@ Public Class frmChanges
                             ' Problem entry.
                             If My.Settings.MaterialsCheck = True Then
                                 Try
-                                    If ((dataRNG1(currVersionCount, 10)).Value).ToString <> ((dataRNG2(cnt, 10)).Value).ToString Then newVersionChanges.Add("Material")
+                                    If dataRNG1(currVersionCount, 10).Value.ToString <> dataRNG2(cnt, 10).Value.ToString Then newVersionChanges.Add("Material")
                                 Catch ex As Exception
                                 End Try
                             End If
                             Try
 
-                                f1VStr = ((dataRNG1(currVersionCount, 11)).Value).ToString.Split(",")
-                                f2VStr = ((dataRNG2(cnt, 11)).Value).ToString.Split(",")
+                                f1VStr = dataRNG1(currVersionCount, 11).Value.ToString.Split(",")
+                                f2VStr = dataRNG2(cnt, 11).Value.ToString.Split(",")
 
                                 f1VF = ""
                                 f2VF = ""
@@ -2153,9 +2153,9 @@ Public Class frmChanges
 
         For currLoop = 1 To (UsedRng2.RowCount - 1) Step 1
             wasPresent = False
-            f2V = ((dataRNG2(currLoop, 0)).Value).ToString
+            f2V = dataRNG2(currLoop, 0).Value.ToString
             For cnt = 1 To (UsedRng1.RowCount - 1) Step 1
-                f1V = ((dataRNG1(cnt, 0)).Value).ToString
+                f1V = dataRNG1(cnt, 0).Value.ToString
                 If f2V = f1V Then
                     wasPresent = True
                     Exit For
@@ -2204,48 +2204,48 @@ Public Class frmChanges
                 newVersionChanges = New List(Of String)
                 elementPresent = False
 
-                f1V = ((dataRNG1(currVersionCount, 0)).Value).ToString
+                f1V = dataRNG1(currVersionCount, 0).Value.ToString
 
                 For cnt = 1 To (UsedRng2.RowCount - 1) Step 1
 
-                    f2V = ((dataRNG2(cnt, 0)).Value).ToString
+                    f2V = dataRNG2(cnt, 0).Value.ToString
 
                     Select Case f1V
                         Case f2V
 
                             elementPresent = True
 
-                            If ((dataRNG1(currVersionCount, 1)).Value).ToString <> ((dataRNG2(cnt, 1)).Value).ToString Then newVersionChanges.Add("Name")
-                            If ((dataRNG1(currVersionCount, 2)).Value).ToString <> ((dataRNG2(cnt, 2)).Value).ToString Then newVersionChanges.Add("Base Level")
+                            If dataRNG1(currVersionCount, 1).Value.ToString <> dataRNG2(cnt, 1).Value.ToString Then newVersionChanges.Add("Name")
+                            If dataRNG1(currVersionCount, 2).Value.ToString <> dataRNG2(cnt, 2).Value.ToString Then newVersionChanges.Add("Base Level")
 
-                            double1 = ((dataRNG1(currVersionCount, 3)).Value).ToString
-                            double2 = ((dataRNG2(cnt, 3)).Value).ToString
+                            double1 = dataRNG1(currVersionCount, 3).Value.ToString
+                            double2 = dataRNG2(cnt, 3).Value.ToString
                             double1 = Math.Round(double1 / tp) * tp
                             double2 = Math.Round(double2 / tp) * tp
                             If double1 <> double2 Then newVersionChanges.Add("Base Offset")
 
-                            If ((dataRNG1(currVersionCount, 4)).Value).ToString <> ((dataRNG2(cnt, 4)).Value).ToString Then newVersionChanges.Add("Top Level")
+                            If dataRNG1(currVersionCount, 4).Value.ToString <> dataRNG2(cnt, 4).Value.ToString Then newVersionChanges.Add("Top Level")
 
-                            double1 = ((dataRNG1(currVersionCount, 5)).Value).ToString
-                            double2 = ((dataRNG2(cnt, 5)).Value).ToString
+                            double1 = dataRNG1(currVersionCount, 5).Value.ToString
+                            double2 = dataRNG2(cnt, 5).Value.ToString
                             double1 = Math.Round(double1 / tp) * tp
                             double2 = Math.Round(double2 / tp) * tp
                             If double1 <> double2 Then newVersionChanges.Add("Top Offset")
 
-                            If ((dataRNG1(currVersionCount, 6)).Value).ToString <> ((dataRNG2(cnt, 6)).Value).ToString Then newVersionChanges.Add("Location")
+                            If dataRNG1(currVersionCount, 6).Value.ToString <> dataRNG2(cnt, 6).Value.ToString Then newVersionChanges.Add("Location")
 
-                            If ((dataRNG1(currVersionCount, 7)).Value).ToString <> ((dataRNG2(cnt, 7)).Value).ToString Then newVersionChanges.Add("Volume")
+                            If dataRNG1(currVersionCount, 7).Value.ToString <> dataRNG2(cnt, 7).Value.ToString Then newVersionChanges.Add("Volume")
 
                             If My.Settings.MaterialsCheck = True Then
                                 Try
-                                    If ((dataRNG1(currVersionCount, 8)).Value).ToString <> ((dataRNG2(cnt, 8)).Value).ToString Then newVersionChanges.Add("Material")
+                                    If dataRNG1(currVersionCount, 8).Value.ToString <> dataRNG2(cnt, 8).Value.ToString Then newVersionChanges.Add("Material")
                                 Catch ex As Exception
 
                                 End Try
                             End If
 
-                            f1VStr = ((dataRNG1(currVersionCount, 9)).Value).ToString.Split(",")
-                            f2VStr = ((dataRNG2(cnt, 9)).Value).ToString.Split(",")
+                            f1VStr = dataRNG1(currVersionCount, 9).Value.ToString.Split(",")
+                            f2VStr = dataRNG2(cnt, 9).Value.ToString.Split(",")
 
                             f1VF = ""
                             f2VF = ""
@@ -2307,9 +2307,9 @@ Public Class frmChanges
 
         For currLoop = 1 To (UsedRng2.RowCount - 1) Step 1
             wasPresent = False
-            f2V = ((dataRNG2(currLoop, 0)).Value).ToString
+            f2V = dataRNG2(currLoop, 0).Value.ToString
             For cnt = 1 To (UsedRng1.RowCount - 1) Step 1
-                f1V = ((dataRNG1(cnt, 0)).Value).ToString
+                f1V = dataRNG1(cnt, 0).Value.ToString
                 If f2V = f1V Then
                     wasPresent = True
                     Exit For
@@ -2575,16 +2575,16 @@ Public Class frmChanges
                 If i = 0 Then
                     ' rw.Row is the absolute worksheet row, so it addresses the active sheet
                     ' directly, whatever the selection's position.
-                    myId = (wb.ActiveWorksheet.Cells(rw.Row, 0).Value).ToString
+                    myId = wb.ActiveWorksheet.Cells(rw.Row, 0).Value.ToString
                 Else
-                    myId = myId & ";" & (wb.ActiveWorksheet.Cells(rw.Row, 0).Value).ToString
+                    myId = myId & ";" & wb.ActiveWorksheet.Cells(rw.Row, 0).Value.ToString
 
                 End If
                 i = i + 1
 
             Next
         Else
-            myId = (wb.ActiveWorksheet.Cells(CurrRow, 0).Value).ToString
+            myId = wb.ActiveWorksheet.Cells(CurrRow, 0).Value.ToString
         End If
         ' The lock is released before the clipboard call so the view is not held while the
         ' clipboard is set.
@@ -2674,11 +2674,11 @@ Public Class frmChanges
         For cnt = 1 To (origUsedRange.RowCount - 1) Step 1
 
             ' TryParse skips the header row and any row whose ID is not an integer.
-            If Integer.TryParse(((origData(cnt, 0)).Value).ToString, tryRow) Then
+            If Integer.TryParse(origData(cnt, 0).Value.ToString, tryRow) Then
 
                 ' This must match the text written by RunComparison exactly.
-                If ((origData(cnt, 1)).Value).ToString = "Removed Element, not present in this version" Then
-                    opData(rowCount, 0).Value = ((origData(cnt, 0)).Value).ToString
+                If origData(cnt, 1).Value.ToString = "Removed Element, not present in this version" Then
+                    opData(rowCount, 0).Value = origData(cnt, 0).Value.ToString
                     rowCount = rowCount + 1
                 End If
 
@@ -2722,11 +2722,11 @@ Public Class frmChanges
 
         For cnt = 1 To (origUsedRange.RowCount - 1) Step 1
 
-            If Integer.TryParse(((origData(cnt, 0)).Value).ToString, tryRow) Then
+            If Integer.TryParse(origData(cnt, 0).Value.ToString, tryRow) Then
 
                 ' This must match the text written by RunComparison exactly.
-                If ((origData(cnt, 1)).Value).ToString = "New Element, not present in older version" Then
-                    opData(rowCount, 0).Value = ((origData(cnt, 0)).Value).ToString
+                If origData(cnt, 1).Value.ToString = "New Element, not present in older version" Then
+                    opData(rowCount, 0).Value = origData(cnt, 0).Value.ToString
                     rowCount = rowCount + 1
                 End If
 
@@ -2770,13 +2770,13 @@ Public Class frmChanges
 
 
         For cnt = 1 To (origUsedRange.RowCount - 1) Step 1
-            If Integer.TryParse(((origData(cnt, 0)).Value).ToString, tryRow) Then
+            If Integer.TryParse(origData(cnt, 0).Value.ToString, tryRow) Then
 
-                If (((origData(cnt, 1)).Value).ToString <> "No Change") And
-                        (((origData(cnt, 1)).Value).ToString <> "New Element, not present in older version") And
-                        (((origData(cnt, 1)).Value).ToString <> "Removed Element, not present in this version") Then
-                    opData(rowCount, 0).Value = ((origData(cnt, 0)).Value).ToString
-                    opData(rowCount, 1).Value = ((origData(cnt, 1)).Value).ToString
+                If (origData(cnt, 1).Value.ToString <> "No Change") And
+                        (origData(cnt, 1).Value.ToString <> "New Element, not present in older version") And
+                        (origData(cnt, 1).Value.ToString <> "Removed Element, not present in this version") Then
+                    opData(rowCount, 0).Value = origData(cnt, 0).Value.ToString
+                    opData(rowCount, 1).Value = origData(cnt, 1).Value.ToString
                     rowCount = rowCount + 1
 
                 End If

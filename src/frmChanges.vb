@@ -38,7 +38,7 @@ Public Class frmChanges
         ' A run that fails before the models are closed below closes them and releases the lock
         ' before the error goes on.
         Dim currDoc As Document = Nothing
-        Dim newDoc As Document = Nothing
+        Dim prevDoc As Document = Nothing
         Dim difWb As IWorkbook = Nothing
         Try
 
@@ -730,7 +730,7 @@ Public Class frmChanges
         ' This file name is the key that the by-name lookup after the second extraction relies on.
         currWB.SaveAs(Path.GetTempPath & "Current Model.xlsx", FileFormat.OpenXMLWorkbook)
 
-        newDoc = Rvtapp.Application.OpenDocumentFile(f2)
+        prevDoc = Rvtapp.Application.OpenDocumentFile(f2)
 
         ' The previous version goes into a new workbook in the same workbook set. Both extractions
         ' and the difference workbook therefore share one set and one lock.
@@ -751,16 +751,16 @@ Public Class frmChanges
         infoRNG2(5, 0).Value = "Previous Version:"
         infoRNG2(6, 0).Value = f2
 
-        ' From here the f2 extraction repeats the f1 steps against newDoc and writes sheets ending
+        ' From here the f2 extraction repeats the f1 steps against prevDoc and writes sheets ending
         ' in " 2". Any change to columns, fallbacks or the licence limit above must be repeated
         ' here.
-        ec = New FilteredElementCollector(newDoc)
+        ec = New FilteredElementCollector(prevDoc)
         walls = ec.OfClass(GetType(Wall)).ToElements()
 
-        floors = New FilteredElementCollector(newDoc).OfCategory(BuiltInCategory.OST_Floors)
-        scolumns = New FilteredElementCollector(newDoc).OfCategory(BuiltInCategory.OST_StructuralColumns)
-        sbeams = New FilteredElementCollector(newDoc).OfCategory(BuiltInCategory.OST_StructuralFraming)
-        acolumns = New FilteredElementCollector(newDoc).OfCategory(BuiltInCategory.OST_Columns)
+        floors = New FilteredElementCollector(prevDoc).OfCategory(BuiltInCategory.OST_Floors)
+        scolumns = New FilteredElementCollector(prevDoc).OfCategory(BuiltInCategory.OST_StructuralColumns)
+        sbeams = New FilteredElementCollector(prevDoc).OfCategory(BuiltInCategory.OST_StructuralFraming)
+        acolumns = New FilteredElementCollector(prevDoc).OfCategory(BuiltInCategory.OST_Columns)
 
         rowCount = 0
         If Not visited2 Then
@@ -783,7 +783,7 @@ Public Class frmChanges
 
                 type = thisWall.Name
 
-                Dim Level As Level = TryCast(newDoc.GetElement(thisWall.LevelId), Level)
+                Dim Level As Level = TryCast(prevDoc.GetElement(thisWall.LevelId), Level)
 
                 Dim topconst As Parameter
                 topconst = thisWall.LookupParameter("Top Constraint")
@@ -798,7 +798,7 @@ Public Class frmChanges
                     Dim materialCount As Integer = materials.Count
                     For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
-                            matStr = matStr & "|" & (TryCast(newDoc.GetElement(materials(cnt)), Material)).Name
+                            matStr = matStr & "|" & (TryCast(prevDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
                             matStr = matStr & "|" & "Unknown"
                         End Try
@@ -904,7 +904,7 @@ Public Class frmChanges
                     End Try
 
                     Try
-                        Dim Lev As Level = TryCast(newDoc.GetElement(thisFloor.LevelId), Level)
+                        Dim Lev As Level = TryCast(prevDoc.GetElement(thisFloor.LevelId), Level)
                         level = Lev.Name
                     Catch ex As Exception
                         Dim lvl As Autodesk.Revit.DB.Parameter = curEle.LookupParameter("Level")
@@ -959,7 +959,7 @@ Public Class frmChanges
                         Dim materialCount As Integer = materials.Count
                         For cnt As Integer = 0 To materialCount - 1 Step 1
                             Try
-                                matStr = matStr & "|" & (TryCast(newDoc.GetElement(materials(cnt)), Material)).Name
+                                matStr = matStr & "|" & (TryCast(prevDoc.GetElement(materials(cnt)), Material)).Name
                             Catch ex As Exception
                                 matStr = matStr & "|" & "Unknown"
                             End Try
@@ -1056,7 +1056,7 @@ Public Class frmChanges
                 Dim edgeLen As String = ""
 
                 Try
-                    Dim Lvl As Level = TryCast(newDoc.GetElement(thisColumn.LevelId), Level)
+                    Dim Lvl As Level = TryCast(prevDoc.GetElement(thisColumn.LevelId), Level)
                     level = Lvl.Name
                 Catch ex As Exception
                     param = curEle.LookupParameter("Base Level")
@@ -1087,7 +1087,7 @@ Public Class frmChanges
                     Dim materialCount As Integer = materials.Count
                     For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
-                            matStr = matStr & "|" & (TryCast(newDoc.GetElement(materials(cnt)), Material)).Name
+                            matStr = matStr & "|" & (TryCast(prevDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
                             matStr = matStr & "|" & "Unknown"
                         End Try
@@ -1199,7 +1199,7 @@ Public Class frmChanges
                     Dim materialCount As Integer = materials.Count
                     For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
-                            matStr = matStr & "|" & (TryCast(newDoc.GetElement(materials(cnt)), Material)).Name
+                            matStr = matStr & "|" & (TryCast(prevDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
                             matStr = matStr & "|" & "Unknown"
                         End Try
@@ -1273,7 +1273,7 @@ Public Class frmChanges
                 Dim edgeLen As String = ""
 
                 Try
-                    Dim Lvl As Level = TryCast(newDoc.GetElement(thisColumn.LevelId), Level)
+                    Dim Lvl As Level = TryCast(prevDoc.GetElement(thisColumn.LevelId), Level)
                     level = Lvl.Name
                 Catch ex As Exception
                     Try
@@ -1312,7 +1312,7 @@ Public Class frmChanges
                     Dim materialCount As Integer = materials.Count
                     For cnt As Integer = 0 To materialCount - 1 Step 1
                         Try
-                            matStr = matStr & "|" & (TryCast(newDoc.GetElement(materials(cnt)), Material)).Name
+                            matStr = matStr & "|" & (TryCast(prevDoc.GetElement(materials(cnt)), Material)).Name
                         Catch ex As Exception
                             matStr = matStr & "|" & "Unknown"
                         End Try
@@ -2336,7 +2336,7 @@ Public Class frmChanges
 
         Catch
             If currDoc IsNot Nothing Then currDoc.Close(False)
-            If newDoc IsNot Nothing Then newDoc.Close(False)
+            If prevDoc IsNot Nothing Then prevDoc.Close(False)
             Me.WorkbookView1.ReleaseLock()
             Throw
         End Try
@@ -2346,7 +2346,7 @@ Public Class frmChanges
         currWB.Close()
         wb.Close()
         currDoc.Close(False)
-        newDoc.Close(False)
+        prevDoc.Close(False)
 
         Me.Text = "Delta Tools"
 

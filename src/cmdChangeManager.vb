@@ -375,8 +375,8 @@ Public Class c_cmdChangeManager
 
             tCOPY3.Commit()
             difView.GetLock()
-            ' The workbook is saved under the lock so no other holder of the view can write to it during
-            ' the save; a failed save still releases it.
+            ' The workbook is saved under the lock so no other holder of the view can write to it
+            ' during the save; a failed save still releases it.
             Try
                 difWb.SaveAs(XLSPath, SpreadsheetGear.FileFormat.OpenXMLWorkbook)
             Finally
